@@ -6,9 +6,6 @@ Imports Microsoft.Win32
 Partial Public Class QUARITIX_Main
     Inherits System.Windows.Forms.Form
 
-    ' Flags
-    Private Const PGM_FLG_MASK As Integer = 15 ' $0F
-
     ' current state
     ' Settings for logging etc.
 
@@ -98,8 +95,8 @@ Partial Public Class QUARITIX_Main
                 MainKey = Registry.CurrentUser.CreateSubKey("Software\Ralralia GmbH\GalneVia", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
                 MainKey.SetValue("Default_COM", DefPort, RegistryValueKind.String)        ' Setting
                 MainKey.SetValue("Default_Baud", DefBaud, RegistryValueKind.DWord)         ' Setting
-                MainKey.SetValue("Default_Parity", DefParity, RegistryValueKind.String)        ' Setting
-                MainKey.SetValue("Default_Stop", DefStopbit, RegistryValueKind.String)        ' Setting
+                MainKey.SetValue("Default_Parity", CStr(DefParity), RegistryValueKind.String)        ' Setting
+                MainKey.SetValue("Default_Stop", CStr(DefStopbit), RegistryValueKind.String)        ' Setting
                 MainKey.SetValue("Prefix_Chars", PrefixChars, RegistryValueKind.String)   ' Setting
                 MainKey.SetValue("RecognizeAllCOMs", CBool(True), RegistryValueKind.DWord)    ' Setting
 
@@ -124,8 +121,8 @@ Partial Public Class QUARITIX_Main
                     MainKey = OurReg.CreateSubKey("GalneVia", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
                     MainKey.SetValue("Default_COM", DefPort, RegistryValueKind.String)        ' Setting
                     MainKey.SetValue("Default_Baud", DefBaud, RegistryValueKind.DWord)         ' Setting
-                    MainKey.SetValue("Default_Parity", DefParity, RegistryValueKind.String)        ' Setting
-                    MainKey.SetValue("Default_Stop", DefStopbit, RegistryValueKind.String)        ' Setting
+                    MainKey.SetValue("Default_Parity", CStr(DefParity), RegistryValueKind.String)        ' Setting
+                    MainKey.SetValue("Default_Stop", CStr(DefStopbit), RegistryValueKind.String)        ' Setting
                     MainKey.SetValue("Prefix_Chars", PrefixChars, RegistryValueKind.String)        ' Setting
                     MainKey.SetValue("Pre Command", PreCmd, RegistryValueKind.String)
                     MainKey.SetValue("Post Command", PostCmd, RegistryValueKind.String)

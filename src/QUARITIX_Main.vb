@@ -279,6 +279,12 @@ Partial Public Class QUARITIX_Main
   Private Const sDLE_SYN As String = sDLE & sSYN
   Private Const sDLE_CAN As String = sDLE & sCAN
 
+  ''' <summary>
+  ''' CR ends every station command. CRLF ends a partial command and closes the XR read reply.
+  ''' </summary>
+  Private Const CR As String = vbCr
+  Private Const CRLF As String = vbCrLf
+
 #End Region
 
   ''' <summary>
