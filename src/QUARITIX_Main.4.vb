@@ -335,7 +335,7 @@ Partial Public Class QUARITIX_Main
                 Else
                     Wait(Delay)
                 End If
-                reply = SerialPort1.ReadExisting
+                If SerialPort1.BytesToRead > 0 Then reply = SerialPort1.ReadExisting
                 rep -= 1
             Loop While reply = "" And rep > 0
             trys -= 1
@@ -407,7 +407,7 @@ Partial Public Class QUARITIX_Main
                     ' Reads the device reply after each line so it does not mix with the next one.
                     ' The reply is not logged.
                     Wait(500)
-                    ModemStr = SerialPort1.ReadExisting
+                    If SerialPort1.BytesToRead > 0 Then ModemStr = SerialPort1.ReadExisting
                 End If
             End If
         Next
@@ -501,7 +501,8 @@ Partial Public Class QUARITIX_Main
                 Application.DoEvents()
                 Threading.Thread.Sleep(10)
                 w -= 10
-                TalkQUARITIX += SerialPort1.ReadExisting
+                ' Read only what waits: Mono's ReadExisting blocks on an empty port.
+                If SerialPort1.BytesToRead > 0 Then TalkQUARITIX += SerialPort1.ReadExisting
             Loop Until (TalkQUARITIX.Contains(TestStr) And TalkQUARITIX.Length >= MinTestLen) Or w <= 0
 
             Repeat -= 1

@@ -7,7 +7,7 @@ Public Class StartTests
     Public Sub FirstStartShowsWelcomeAndCreatesSettings()
         Registry.CurrentUser.DeleteSubKeyTree("Software\Ralralia GmbH", False)
         Dim log As String = ""
-        Dim width, height As Object
+        Dim width As Object = Nothing, height As Object = Nothing
         UiThread.Run(Sub()
                          Using f As New GalneVia.QUARITIX_Main()
                              f.Show()

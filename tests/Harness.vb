@@ -1,0 +1,105 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Reflection
+Imports System.Resources
+
+''' <summary>
+''' Drives the program's main form the way a user does: a click in the log, the context menu, the
+''' dialogs it opens. All of it runs on the one UI thread of UiThread.
+''' </summary>
+Public Module Harness
+    Private ReadOnly Program As Assembly = GetType(GalneVia.QUARITIX_Main).Assembly
+    Private ReadOnly Strings As New ResourceManager("GalneVia.QUARITIX_WUpStrings", Program)
+
+    ''' <summary>A text of the program's strings, in the current UI culture.</summary>
+    Public Function Str(ByVal name As String) As String
+        Return Strings.GetString(name)
+    End Function
+
+    Public Sub ForgetSettings()
+        Registry.CurrentUser.DeleteSubKeyTree("Software\Ralralia GmbH", False)
+    End Sub
+
+    Public Function StartForm() As GalneVia.QUARITIX_Main
+        Dim f As New GalneVia.QUARITIX_Main()
+        f.Show()
+        Pump(100)
+        Return f
+    End Function
+
+    Public Function Log(ByVal f As Form) As String
+        Return f.Controls("RichTextBox1").Text
+    End Function
+
+    Public Function MenuItem(ByVal f As Form, ByVal index As Integer) As ToolStripItem
+        Return f.Controls("RichTextBox1").ContextMenuStrip.Items(index)
+    End Function
+
+    ''' <summary>A click in the log, which runs the current step.</summary>
+    Public Sub ClickLog(ByVal f As Form)
+        Dim onClick As MethodInfo = GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic)
+        onClick.Invoke(f.Controls("RichTextBox1"), {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next form of type T that opens (a modal dialog) with the given action, from a
+    ''' timer that runs inside the dialog's own message loop.
+    ''' </summary>
+    Public Sub WhenOpen(Of T As Form)(ByVal answer As Action(Of T))
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   For Each open As Form In Application.OpenForms
+                                       If TypeOf open Is T AndAlso open.Visible Then
+                                           timer.Stop()
+                                           timer.Dispose()
+                                           answer(DirectCast(open, T))
+                                           Exit Sub
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+    End Sub
+End Module
+
+''' <summary>
+''' A station (or modem) stand-in of stubs/station on a serial port of its own, through socat. The
+''' lines it receives are collected in Received.
+''' </summary>
+Public Class StandIn
+    Implements IDisposable
+    Private ReadOnly Socat As Process
+    Private ReadOnly Lines As New List(Of String)
+    Public ReadOnly Port As String
+
+    Public Sub New(ByVal port As String, ParamArray args As String())
+        Me.Port = port
+        Dim exe As String = Path.Combine(Path.GetDirectoryName(GetType(StandIn).Assembly.Location), "station", "Station.exe")
+        Dim info As New ProcessStartInfo("socat", "pty,link=" & port & ",raw,echo=0 ""EXEC:mono " & exe & " " & String.Join(" ", args) & """")
+        info.UseShellExecute = False
+        info.RedirectStandardError = True
+        Socat = Process.Start(info)
+        AddHandler Socat.ErrorDataReceived, Sub(s, e)
+                                                If e.Data IsNot Nothing Then SyncLock Lines : Lines.Add(e.Data) : End SyncLock
+                                            End Sub
+        Socat.BeginErrorReadLine()
+        Dim until As Date = Now.AddSeconds(10)
+        While Not File.Exists(port) AndAlso Now < until
+            Threading.Thread.Sleep(50)
+        End While
+    End Sub
+
+    Public ReadOnly Property Received As List(Of String)
+        Get
+            SyncLock Lines
+                Return New List(Of String)(Lines)
+            End SyncLock
+        End Get
+    End Property
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not Socat.HasExited Then Socat.Kill()
+        Socat.WaitForExit(5000)
+        ' A killed socat leaves its link behind, pointing at a pseudo-terminal that comes again.
+        File.Delete(Port)
+    End Sub
+End Class
