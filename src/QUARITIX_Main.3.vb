@@ -1110,8 +1110,8 @@ Partial Public Class QUARITIX_Main
             RichTextBox1.ScrollToCaret()
           End If
 
-          ' Keeps only the directory, with backslashes, for the next dialog.
-          LoadPath = Mid(OpenFileDialog1.FileName, 1, OpenFileDialog1.FileName.LastIndexOf("\"))
+          ' Keeps only the directory, with the platform's separator, for the next dialog.
+          LoadPath = Mid(OpenFileDialog1.FileName, 1, OpenFileDialog1.FileName.LastIndexOf(Path.DirectorySeparatorChar))
 
           Try
             ' When the parent key does not exist, OpenSubKey returns Nothing. The resulting

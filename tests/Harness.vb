@@ -59,6 +59,57 @@ Public Module Harness
                                End Sub
         timer.Start()
     End Sub
+
+    ''' <summary>
+    ''' Answers the modal dialogs that open from now on, one reply each, in their order.
+    ''' </summary>
+    Public Sub Answer(ParamArray replies As Action(Of Form)())
+        Dim queue As New Queue(Of Action(Of Form))(replies)
+        Dim seen As New HashSet(Of Form)
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   For Each open As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
+                                       If open.Modal AndAlso open.Visible AndAlso seen.Add(open) Then
+                                           Dim reply As Action(Of Form) = queue.Dequeue()
+                                           If queue.Count = 0 Then timer.Stop() : timer.Dispose()
+                                           reply(open)
+                                           Exit Sub
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+    End Sub
+
+    ''' <summary>A reply that closes a message box (or any dialog) with the given result.</summary>
+    Public Function Press(ByVal result As DialogResult) As Action(Of Form)
+        Return Sub(d) d.DialogResult = result
+    End Function
+
+    ''' <summary>A reply that picks a file in Mono's file dialog, as a user types it and presses Open.</summary>
+    Public Function ChooseFile(ByVal dialog As FileDialog, ByVal file As String) As Action(Of Form)
+        Return Sub(d)
+                   Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+                   Dim name As ComboBox = DirectCast(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(dialog), ComboBox)
+                   Dim open As Button = DirectCast(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(dialog), Button)
+                   name.Text = file
+                   open.PerformClick()
+               End Sub
+    End Function
+
+    ''' <summary>A copy of a firmware sample of stubs/firmware in a folder of its own.</summary>
+    Public Function Firmware(ByVal name As String) As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(folder)
+        Dim copy As String = Path.Combine(folder, name)
+        File.Copy(Path.Combine(Path.GetDirectoryName(GetType(StandIn).Assembly.Location), "firmware", name), copy)
+        Return copy
+    End Function
+
+    ''' <summary>A choice in the context menu's item 0, which reads next, previous, remote, direct or abort.</summary>
+    Public Sub ChooseStep(ByVal f As GalneVia.QUARITIX_Main, ByVal text As String)
+        Dim handler As MethodInfo = GetType(GalneVia.QUARITIX_Main).GetMethod("SchrittÜberspringenToolStripMenuItem_Click", BindingFlags.Instance Or BindingFlags.NonPublic)
+        handler.Invoke(f, {New ToolStripMenuItem(text), EventArgs.Empty})
+    End Sub
 End Module
 
 ''' <summary>

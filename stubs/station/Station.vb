@@ -3,6 +3,7 @@
 ' its standard input and output, which socat links to a pseudo-terminal (see README). Its state
 ' comes from its arguments, key=value:
 '   version=3.0221 voltage=12.3 boot=2269 addr= (station address) nak=0 (1: does not answer LEVEL)
+'   noupdate=0 (1: does not answer UPDATE)
 '   DA DC DI DS DV ME MU MI OD A# FL PS IF: the fields of the ident reply
 '   mode=modem nocarrier=NUMBER (a number that answers NO CARRIER)
 ' Every line it receives is written to standard error, for the tests to read.
@@ -108,6 +109,7 @@ Public Class Station
                 Next
                 Output(bytes.ToString() & "  " & vbCrLf)
             Case "*UPDATE"
+                If Arg("noupdate", "0") = "1" Then Exit Sub
                 UpdateMode = True
                 Segment = 0
                 Output("VERSION " & Arg("version", "3.0221") & vbCr)
