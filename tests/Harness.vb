@@ -105,6 +105,20 @@ Public Module Harness
         Return copy
     End Function
 
+    ''' <summary>
+    ''' Runs the current step with a click and returns what it added to the log: the text after the
+    ''' log's former end (the log is rewritten as a whole, so its length alone does not say).
+    ''' </summary>
+    Public Function NextStep(ByVal f As Form) As String
+        Dim former As String = Log(f).TrimEnd()
+        Dim anchor As String = former.Substring(Math.Max(0, former.Length - 30))
+        ClickLog(f)
+        If f.IsDisposed Then Return ""
+        Dim now As String = Log(f)
+        Dim at As Integer = If(anchor.Length = 0, -1, now.IndexOf(anchor, Math.Max(0, Math.Min(now.Length, former.Length) - anchor.Length - 100)))
+        Return If(at < 0, now, now.Substring(at + anchor.Length))
+    End Function
+
     ''' <summary>A choice in the context menu's item 0, which reads next, previous, remote, direct or abort.</summary>
     Public Sub ChooseStep(ByVal f As GalneVia.QUARITIX_Main, ByVal text As String)
         Dim handler As MethodInfo = GetType(GalneVia.QUARITIX_Main).GetMethod("SchrittÜberspringenToolStripMenuItem_Click", BindingFlags.Instance Or BindingFlags.NonPublic)

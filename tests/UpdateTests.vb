@@ -2,14 +2,14 @@ Imports System.IO
 
 ''' <summary>Jobs 7 to 10: load and check a firmware file, update mode, transfer, new version.</summary>
 Public Class UpdateTests
-    Private Const Plain As String = "QUARITIX_UpV3.0300.hex"
-    Private Const Crypt As String = "QUARITIX_UpV3.0300_crypt.hex"
+    Friend Const Plain As String = "QUARITIX_UpV3.0300.hex"
+    Friend Const Crypt As String = "QUARITIX_UpV3.0300_crypt.hex"
 
     ''' <summary>
     ''' Scans (choosing the station of the given index when there are two), then loads the file at
     ''' step 2 with the given replies to what it asks. Returns what step 2 wrote in the log.
     ''' </summary>
-    Private Shared Function LoadFile(ByVal f As GalneVia.QUARITIX_Main, ByVal station As Integer, ByVal file As String, ParamArray questions As Action(Of Form)()) As String
+    Friend Shared Function LoadFile(ByVal f As GalneVia.QUARITIX_Main, ByVal station As Integer, ByVal file As String, ParamArray questions As Action(Of Form)()) As String
         Dim replies As New List(Of Action(Of Form))
         If station >= 0 Then
             replies.Add(Sub(d)
@@ -22,9 +22,7 @@ Public Class UpdateTests
         replies.AddRange(questions)
         Answer(replies.ToArray())
         ClickLog(f)
-        Dim before As Integer = Log(f).Length
-        ClickLog(f)
-        Return Log(f).Substring(before)
+        Return NextStep(f)
     End Function
 
     <Fact>
@@ -69,13 +67,41 @@ Public Class UpdateTests
                              ' Cancel goes back to the station search.
                              Using f = StartForm()
                                  LoadFile(f, 1, Firmware(Plain), Press(DialogResult.Cancel))
-                                 Dim before As Integer = Log(f).Length
                                  Answer(Press(DialogResult.Cancel))
-                                 ClickLog(f)
-                                 Assert.Contains(Str("sIdentQUARITIX"), Log(f).Substring(before))
+                                 Assert.Contains(Str("sIdentQUARITIX"), NextStep(f))
                              End Using
                          End Sub)
             Assert.Contains("*ADMIN SAVE CONFIG", older.Received)
+        End Using
+    End Sub
+
+
+    <Fact>
+    Public Sub UpdateModeIsSwitchedOn()
+        ForgetSettings()
+        Using station As New StandIn("/dev/ttyUSB10")
+            UiThread.Run(Sub()
+                             Using f = StartForm()
+                                 LoadFile(f, -1, Firmware(Plain))
+                                 Dim shown As String = NextStep(f)
+                                 Assert.Contains("OK", shown)
+                                 Assert.Contains(Str("sInfoFirmVersQUARITIX") & " 3.0221", shown)
+                                 Assert.Contains(Str("sStep4Txt"), shown)
+                                 ' Asked again, the station is already in update mode: NAK, and on to step 4.
+                                 ChooseStep(f, Str("sStepPrev"))
+                                 Assert.Contains(Str("sAlreadyUpdateMode"), Log(f))
+                             End Using
+                         End Sub)
+        End Using
+        ' No answer: the wizard stays at step 3.
+        Using silent As New StandIn("/dev/ttyUSB10", "noupdate=1")
+            UiThread.Run(Sub()
+                             Using f = StartForm()
+                                 LoadFile(f, -1, Firmware(Plain))
+                                 Assert.Contains(Str("sWarnMode"), NextStep(f))
+                                 Assert.Contains(Str("sWarnMode"), NextStep(f))
+                             End Using
+                         End Sub)
         End Using
     End Sub
 End Class

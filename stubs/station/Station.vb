@@ -20,6 +20,7 @@ Public Class Station
     Private AfterDle As Boolean
     Private UpdateMode As Boolean
     Private ChecksumsHeld As Boolean = True
+    Private EndSeen As Boolean
     Private Segment As Integer
     Private NewMajor As Integer = -1
     Private NewBuild As Integer = -1
@@ -60,6 +61,7 @@ Public Class Station
     ''' <summary>The station starts again with what the update brought: command mode, new version.</summary>
     Private Sub Restart()
         UpdateMode = False
+        EndSeen = False
         If NewMajor >= 0 AndAlso NewBuild >= 0 Then
             Args("version") = NewMajor.ToString() & "." & NewBuild.ToString("D4")
         End If
@@ -86,6 +88,8 @@ Public Class Station
         If UpdateMode Then
             If kind = "!"c AndAlso command = "CRC" Then
                 Output(DLE & If(ChecksumsHeld, ChrW(&H16), ChrW(&H18)))
+                ' With the end acknowledged and every checksum held, the new firmware starts.
+                If EndSeen AndAlso ChecksumsHeld Then Restart()
             ElseIf kind = "*"c AndAlso command = "UPDATE" Then
                 Output(DLE & ChrW(&H15))
             End If
@@ -145,6 +149,7 @@ Public Class Station
     ''' <summary>Checks an Intel HEX record and notes the version that the program records carry.</summary>
     Private Sub Record(ByVal r As String)
         If r = ":00000001FF" Then
+            EndSeen = True
             Output(DLE & ChrW(4))
             Exit Sub
         End If
