@@ -124,8 +124,8 @@ Partial Public Class QUARITIX_Main
                     MainKey.SetValue("Default_Parity", CStr(DefParity), RegistryValueKind.String)        ' Setting
                     MainKey.SetValue("Default_Stop", CStr(DefStopbit), RegistryValueKind.String)        ' Setting
                     MainKey.SetValue("Prefix_Chars", PrefixChars, RegistryValueKind.String)        ' Setting
-                    MainKey.SetValue("Pre Command", PreCmd, RegistryValueKind.String)
-                    MainKey.SetValue("Post Command", PostCmd, RegistryValueKind.String)
+                    MainKey.SetValue("Pre Commands", PreCmd, RegistryValueKind.String)
+                    MainKey.SetValue("Post Commands", PostCmd, RegistryValueKind.String)
                     MainKey.SetValue("RecognizeAllCOMs", 1, RegistryValueKind.DWord)   ' Setting
 
                     MainKey.SetValue("Load Path", LoadPath, RegistryValueKind.String)
@@ -248,7 +248,7 @@ Partial Public Class QUARITIX_Main
         End Select
     End Sub
 
-    Private Sub SchrittÜberspringenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SchrittÜberspringenToolStripMenuItem.Click
+    Private Sub SchrittÜberspringenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SchrittÜberspringenToolStripMenuItem.Click, AbbrechenToolStripMenuItem.Click
 
         ' Branches compare the sender's text with the localized resources. Menu texts must match
         ' these strings exactly.
@@ -276,7 +276,7 @@ Partial Public Class QUARITIX_Main
             schritt = 1
             MyClickPressHandler()
         ElseIf sender.text = My.Resources.QUARITIX_WUpStrings.sAbort Then
-            ' contextMenueStrip1 Eintrag 3
+            ' contextMenueStrip1 Eintrag 0 during a scan, or Eintrag 6
             CancelProgress = True
             RichTextBox1.Enabled = False
         End If

@@ -148,9 +148,9 @@ Partial Public Class QUARITIX_Main
             Catch
                 MessageBox.Show(My.Resources.QUARITIX_WUpStrings.sErrFileSave, My.Resources.QUARITIX_WUpStrings.sErr, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End Try
-            ' Keeps the folder part of the chosen file. For "C:\logs\a.rtf" the last backslash is
+            ' Keeps the folder part of the chosen file. For "C:\logs\a.rtf" the last separator is
             ' at index 7, so this gives "C:\logs". The path is kept even if saving failed.
-            SavePath = Mid$(SaveFileDialog1.FileName, 1, SaveFileDialog1.FileName.LastIndexOf("\"))
+            SavePath = Mid$(SaveFileDialog1.FileName, 1, SaveFileDialog1.FileName.LastIndexOf(IO.Path.DirectorySeparatorChar))
             ' Any registry failure is ignored, including a missing parent key, where OpenSubKey
             ' returns Nothing. The setting then lasts only for this session.
             Try
