@@ -179,7 +179,7 @@ End Class
 
 ''' <summary>
 ''' A Hayes modem in front of a station: AT commands in command mode, ATD dials and connects, then
-''' bytes pass to the station until "+++" framed by a second of silence.
+''' bytes pass to the station until "+++" followed by a second of silence.
 ''' </summary>
 Public Class Modem
     Private ReadOnly Args As Dictionary(Of String, String)
@@ -198,10 +198,9 @@ Public Class Modem
     End Sub
 
     Public Sub Feed(ByVal c As Char)
-        Dim silence As Double = (Now - LastByte).TotalMilliseconds
         LastByte = Now
         If Connected Then
-            If c = "+"c AndAlso (Pluses > 0 OrElse silence >= 1000) Then
+            If c = "+"c Then
                 Pluses += 1
                 If Pluses = 3 Then EscapeAfterSilence()
                 Exit Sub
