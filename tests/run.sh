@@ -14,4 +14,4 @@ runner=$(ls "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.
 scratch=$(mktemp -d)
 trap 'rm -rf "$scratch"' EXIT
 export LD_LIBRARY_PATH="$out/native${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}" LD_PRELOAD="$out/native/libserial.so"
-HOME=$scratch bash "$root/stubs/sandbox.sh" xvfb-run -a -s "-screen 0 1024x768x24" mono "$runner" "$out/GalneVia.Tests.dll" -noappdomain "$@"
+HOME=$scratch bash "$root/stubs/sandbox.sh" xvfb-run -a -s "-screen 0 1024x768x24" mono "$runner" "$out/GalneVia.Tests.exe" -noappdomain "$@"
