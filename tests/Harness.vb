@@ -42,25 +42,6 @@ Public Module Harness
     End Sub
 
     ''' <summary>
-    ''' Answers the next form of type T that opens (a modal dialog) with the given action, from a
-    ''' timer that runs inside the dialog's own message loop.
-    ''' </summary>
-    Public Sub WhenOpen(Of T As Form)(ByVal answer As Action(Of T))
-        Dim timer As New Timer With {.Interval = 100}
-        AddHandler timer.Tick, Sub()
-                                   For Each open As Form In Application.OpenForms
-                                       If TypeOf open Is T AndAlso open.Visible Then
-                                           timer.Stop()
-                                           timer.Dispose()
-                                           answer(DirectCast(open, T))
-                                           Exit Sub
-                                       End If
-                                   Next
-                               End Sub
-        timer.Start()
-    End Sub
-
-    ''' <summary>
     ''' Answers the modal dialogs that open from now on, one reply each, in their order.
     ''' </summary>
     Public Sub Answer(ParamArray replies As Action(Of Form)())

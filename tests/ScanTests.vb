@@ -73,14 +73,15 @@ Public Class ScanTests
                              Using f = StartForm()
                                  Dim offered As New List(Of String)
                                  Dim bauds As Integer = -1
-                                 WhenOpen(Of GalneVia.ComChoice)(Sub(d)
-                                                                     For Each item As Object In d.ComboPort.Items
-                                                                         offered.Add(CStr(item))
-                                                                     Next
-                                                                     bauds = d.ComboBaud.Items.Count
-                                                                     d.ComboPort.SelectedIndex = 1
-                                                                     d.OK_Button.PerformClick()
-                                                                 End Sub)
+                                 Answer(Sub(form)
+                                            Dim d = DirectCast(form, GalneVia.ComChoice)
+                                            For Each item As Object In d.ComboPort.Items
+                                                offered.Add(CStr(item))
+                                            Next
+                                            bauds = d.ComboBaud.Items.Count
+                                            d.ComboPort.SelectedIndex = 1
+                                            d.OK_Button.PerformClick()
+                                        End Sub)
                                  ClickLog(f)
                                  Assert.Equal(2, offered.Count)
                                  Assert.StartsWith("/dev/ttyUSB10", offered(0))
