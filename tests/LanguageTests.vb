@@ -24,10 +24,14 @@ Public Class LanguageTests
         Dim info As New ProcessStartInfo("mono", """" & GetType(LanguageTests).Assembly.Location & """ " & culture)
         info.UseShellExecute = False
         info.RedirectStandardOutput = True
+        info.RedirectStandardError = True
+        ' A settings store of its own, so that no other process writes it meanwhile.
+        info.EnvironmentVariables("HOME") = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Using p As Process = Process.Start(info)
+            Dim errors As Threading.Tasks.Task(Of String) = p.StandardError.ReadToEndAsync()
             Dim output As String = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
-            Return output
+            Return output & errors.Result
         End Using
     End Function
 
