@@ -5,10 +5,7 @@
 set -eu
 root=$(cd "$(dirname "$0")" && pwd)
 out=$root/src/bin/run
-mkdir -p "$out"
-gcc -shared -fPIC -O2 -o "$out/libuser32.so" "$root/stubs/user32.c"
-gcc -shared -fPIC -O2 -o "$out/libserial.so" "$root/stubs/serial.c" -ldl
-dotnet build "$root/stubs/station/Station.vbproj" -nologo -v q -o "$out/station" >/dev/null
+bash "$root/stubs/build.sh" "$out"
 dotnet build "$root/src/GalneVia.vbproj" -nologo -v q -o "$out" >/dev/null
 bash "$root/stubs/standin.sh" "$out/station/Station.exe" /dev/ttyUSB0 2>"$out/station0.log" &
 bash "$root/stubs/standin.sh" "$out/station/Station.exe" /dev/ttyUSB1 mode=modem 2>"$out/modem1.log" &

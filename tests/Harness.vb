@@ -16,6 +16,11 @@ Public Module Harness
         Return Strings.GetString(name)
     End Function
 
+    ''' <summary>The program's settings key.</summary>
+    Public Function Settings(Optional ByVal writable As Boolean = False) As RegistryKey
+        Return Registry.CurrentUser.OpenSubKey("Software\Ralralia GmbH\GalneVia", writable)
+    End Function
+
     Public Sub ForgetSettings()
         Registry.CurrentUser.DeleteSubKeyTree("Software\Ralralia GmbH", False)
     End Sub

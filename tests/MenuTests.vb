@@ -3,12 +3,6 @@ Imports System.Reflection
 
 ''' <summary>Jobs 4, 5, 11, 12 and 13: the context menu, the settings and closing the window.</summary>
 Public Class MenuTests
-    Private Const SettingsKey As String = "Software\Ralralia GmbH\GalneVia"
-
-    Private Shared Function Settings() As RegistryKey
-        Return Registry.CurrentUser.OpenSubKey(SettingsKey)
-    End Function
-
     ''' <summary>Types a character into a control as the keyboard does; True when the control took it.</summary>
     Private Shared Function Typed(ByVal box As Control, ByVal c As Char) As Boolean
         Dim e As New KeyPressEventArgs(c)
@@ -22,7 +16,6 @@ Public Class MenuTests
         Using station As New StandIn("/dev/ttyUSB10")
             UiThread.Run(Sub()
                              Using f = StartForm()
-                                 Dim before As Integer = 0
                                  Answer(Sub(d)
                                             Dim c = DirectCast(d, GalneVia.ComChoice)
                                             Assert.Contains("AUTO", c.ComboPort.Items.Cast(Of Object).Select(Function(o) CStr(o)))

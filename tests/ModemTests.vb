@@ -25,7 +25,7 @@ Public Class ModemTests
                                  Assert.Contains("ATFOO... ERROR", text)
                                  Assert.Contains("CONNECT 9600", text)
                                  Assert.Contains(Str("sStep2Txt"), text)
-                                 Assert.Equal("0123456", Registry.CurrentUser.OpenSubKey("Software\Ralralia GmbH\GalneVia").GetValue("Last Number"))
+                                 Assert.Equal("0123456", Settings().GetValue("Last Number"))
                              End Using
                          End Sub)
             Assert.Contains("ATE0", modem.Received)

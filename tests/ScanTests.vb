@@ -96,7 +96,7 @@ Public Class ScanTests
     Public Sub WithoutFullDetectionTheScanStopsAtTheFirst()
         ForgetSettings()
         UiThread.Run(Sub() StartForm().Dispose())
-        Registry.CurrentUser.OpenSubKey("Software\Ralralia GmbH\GalneVia", True).SetValue("RecognizeAllCOMs", 0)
+        Settings(True).SetValue("RecognizeAllCOMs", 0)
         Using first As New StandIn("/dev/ttyUSB10"), second As New StandIn("/dev/ttyUSB11")
             UiThread.Run(Sub()
                              Using f = StartForm()

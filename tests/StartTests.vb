@@ -1,11 +1,9 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class StartTests
-    Private Const SettingsKey As String = "Software\Ralralia GmbH\GalneVia"
-
     <Fact>
     Public Sub FirstStartShowsWelcomeAndCreatesSettings()
-        Registry.CurrentUser.DeleteSubKeyTree("Software\Ralralia GmbH", False)
+        ForgetSettings()
         Dim log As String = ""
         Dim width As Object = Nothing, height As Object = Nothing
         UiThread.Run(Sub()
@@ -14,7 +12,7 @@ Public Class StartTests
                              Pump(200)
                              log = f.Controls("RichTextBox1").Text
                              ' Read before closing: closing stores the window's own geometry.
-                             Using key As RegistryKey = Registry.CurrentUser.OpenSubKey(SettingsKey)
+                             Using key As RegistryKey = Settings()
                                  width = key.GetValue("Window Main W")
                                  height = key.GetValue("Window Main H")
                              End Using
@@ -25,7 +23,7 @@ Public Class StartTests
         Assert.Contains("Willkommen", log)
         Assert.Contains("Schritt 1:", log)
         Assert.Contains("'Schnittstelle manuell konfigurieren'", log)
-        Using key As RegistryKey = Registry.CurrentUser.OpenSubKey(SettingsKey)
+        Using key As RegistryKey = Settings()
             Assert.NotNull(key)
             Assert.Equal("AUTO", key.GetValue("Default_COM"))
             Assert.Equal(9600, key.GetValue("Default_Baud"))

@@ -38,7 +38,7 @@ Public Class UpdateTests
                              End Using
                          End Sub)
         End Using
-        Assert.Equal(Path.GetDirectoryName(file), Registry.CurrentUser.OpenSubKey("Software\Ralralia GmbH\GalneVia").GetValue("Load Path"))
+        Assert.Equal(Path.GetDirectoryName(file), Settings().GetValue("Load Path"))
     End Sub
 
     <Fact>

@@ -5,13 +5,10 @@
 set -eu
 root=$(cd "$(dirname "$0")/.." && pwd)
 out=$root/tests/bin/run
-mkdir -p "$out/native"
-gcc -shared -fPIC -O2 -o "$out/native/libuser32.so" "$root/stubs/user32.c"
-gcc -shared -fPIC -O2 -o "$out/native/libserial.so" "$root/stubs/serial.c" -ldl
-dotnet build "$root/stubs/station/Station.vbproj" -nologo -v q -o "$out/station"
+bash "$root/stubs/build.sh" "$out"
 dotnet build "$root/tests/GalneVia.Tests.vbproj" -nologo -v q -o "$out"
 runner=$(ls "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 scratch=$(mktemp -d)
 trap 'rm -rf "$scratch"' EXIT
-export LD_LIBRARY_PATH="$out/native${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}" LD_PRELOAD="$out/native/libserial.so"
+export LD_LIBRARY_PATH="$out${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}" LD_PRELOAD="$out/libserial.so"
 HOME=$scratch bash "$root/stubs/sandbox.sh" xvfb-run -a -s "-screen 0 1024x768x24" mono "$runner" "$out/GalneVia.Tests.exe" -noappdomain "$@"
