@@ -9,7 +9,7 @@ Public Class ModemDialog
             MsgBox("Es muss eine korrekte Telefonnummer eingegeben werden", MsgBoxStyle.Exclamation, "Fehler")
         End If
 
-        For Each I In Split(PreText.Text, vbCrLf)
+        For Each I In PreText.Lines
             ' Blank lines, such as one left by a trailing line break, are skipped.
             If I.Length > 0 Then
                 ' Case-insensitive, so "atz" also passes.
@@ -19,7 +19,7 @@ Public Class ModemDialog
                 End If
             End If
         Next
-        For Each I In Split(PostText.Text, vbCrLf)
+        For Each I In PostText.Lines
             If I.Length > 0 Then
                 If Not I.StartsWith("AT", True, Nothing) Then
                     MsgBox(PostGroup.Text & " müssen mit AT beginnen", MsgBoxStyle.Exclamation, "Fehler")

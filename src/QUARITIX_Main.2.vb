@@ -232,6 +232,8 @@ Partial Public Class QUARITIX_Main
     End Sub
 
     Private Sub RichTextBox1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RichTextBox1.Click
+        ' Mono raises Click for the right button as well; that click only opens the context menu.
+        If TypeOf e Is MouseEventArgs AndAlso DirectCast(e, MouseEventArgs).Button <> MouseButtons.Left Then Exit Sub
         MyClickPressHandler()
     End Sub
 

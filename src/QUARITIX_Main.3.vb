@@ -2059,12 +2059,11 @@ Partial Public Class QUARITIX_Main
                       ProgressBar1.Increment(1)
                       ' Appendix line layout: characters 1-6 hold a version, and the command
                       ' starts at character 8. Only commands whose version is at least the
-                      ' station's version from the scan are sent. Display needs at least 18
-                      ' characters.
+                      ' station's version from the scan are sent.
                       d = Val(v.Substring(1, 6))
 
                       If d >= PortFound(PFindex).MicroVersion Then
-                        RichTextBox1.Rtf = Mid(RichTextBox1.Rtf, 1, RichTextBox1.Rtf.LastIndexOf("\")) & "\cf0 " & My.Resources.QUARITIX_WUpStrings.sSending & ": " & v.Substring(8, 10) & "... \b0\cf0\par\par}"
+                        RichTextBox1.Rtf = Mid(RichTextBox1.Rtf, 1, RichTextBox1.Rtf.LastIndexOf("\")) & "\cf0 " & My.Resources.QUARITIX_WUpStrings.sSending & ": " & Mid(v, 9, 10) & "... \b0\cf0\par\par}"
                         RichTextBox1.SelectionStart = RichTextBox1.TextLength
                         RichTextBox1.ScrollToCaret()
 

@@ -243,8 +243,8 @@ Partial Public Class QUARITIX_Main
                 DefStopbit = ComSel.ComboStop.SelectedIndex
                 PrefixChars = ComSel.PrefixCharBox.Text
                 StaAddr = ComSel.AddressBox.Text
-                PreCmd = ComSel.PreCmdBox.Text
-                PostCmd = ComSel.PostCmdBox.Text
+                PreCmd = String.Join(vbCrLf, ComSel.PreCmdBox.Lines)
+                PostCmd = String.Join(vbCrLf, ComSel.PostCmdBox.Lines)
                 ' AUTO scans every offered port at every AUTOBAUDS rate. Any other choice narrows
                 ' the scan to one port at one baud.
                 If DefPort = "AUTO" Or IsNothing(DefPort) Then
@@ -297,8 +297,8 @@ Partial Public Class QUARITIX_Main
         If ModemOpt.ShowDialog(Me) = DialogResult.OK Then
             ModemOptions = DialogResult.OK
             LastNum = ModemOpt.TeleBox.Text
-            PreMDCmd = ModemOpt.PreText.Text
-            PostMDCmd = ModemOpt.PostText.Text
+            PreMDCmd = String.Join(vbCrLf, ModemOpt.PreText.Lines)
+            PostMDCmd = String.Join(vbCrLf, ModemOpt.PostText.Lines)
             Try
                 Dim sk2 As RegistryKey
                 sk2 = Registry.CurrentUser.OpenSubKey("Software\Ralralia GmbH\GalneVia", True)

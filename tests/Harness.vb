@@ -40,10 +40,10 @@ Public Module Harness
         Return f.Controls("RichTextBox1").ContextMenuStrip.Items(index)
     End Function
 
-    ''' <summary>A click in the log, which runs the current step.</summary>
-    Public Sub ClickLog(ByVal f As Form)
+    ''' <summary>A click in the log as Mono raises it, for either button; the left one runs the current step.</summary>
+    Public Sub ClickLog(ByVal f As Form, Optional ByVal button As MouseButtons = MouseButtons.Left)
         Dim onClick As MethodInfo = GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic)
-        onClick.Invoke(f.Controls("RichTextBox1"), {EventArgs.Empty})
+        onClick.Invoke(f.Controls("RichTextBox1"), {New MouseEventArgs(button, 1, 10, 10, 0)})
     End Sub
 
     ''' <summary>

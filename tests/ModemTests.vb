@@ -1,12 +1,12 @@
 ''' <summary>Job 6: step 0 reaches a station through a modem; the update over it hangs up at its end.</summary>
 Public Class ModemTests
 
-    ''' <summary>A reply for ModemDialog: the number and the pre modem commands, then OK.</summary>
-    Private Shared Function Dial(ByVal number As String, ByVal pre As String) As Action(Of Form)
+    ''' <summary>A reply for ModemDialog: the number and the lines of the pre modem commands, then OK.</summary>
+    Private Shared Function Dial(ByVal number As String, ParamArray pre As String()) As Action(Of Form)
         Return Sub(d)
                    Dim m = DirectCast(d, GalneVia.ModemDialog)
                    m.TeleBox.Text = number
-                   m.PreText.Text = pre
+                   m.PreText.Lines = pre
                    m.OK_Button.PerformClick()
                End Sub
     End Function
@@ -17,7 +17,7 @@ Public Class ModemTests
         Using station As New StandIn("/dev/ttyUSB10"), modem As New StandIn("/dev/ttyUSB11", "mode=modem")
             UiThread.Run(Sub()
                              Using f = StartForm()
-                                 Answer(Dial("0123456", "ATM0" & vbCrLf & "ATFOO"))
+                                 Answer(Dial("0123456", "ATM0", "ATFOO"))
                                  ChooseStep(f, Str("sMenuCfgRemote"))
                                  Dim text As String = Log(f)
                                  Assert.Contains(Str("sIdentModem") & " /dev/ttyUSB10", text)
@@ -29,6 +29,8 @@ Public Class ModemTests
                              End Using
                          End Sub)
             Assert.Contains("ATE0", modem.Received)
+            Assert.Contains("ATM0", modem.Received)
+            Assert.Contains("ATFOO", modem.Received)
             Assert.Contains("ATD0123456", modem.Received)
             Assert.Contains("*LEVEL", modem.Received)
         End Using
@@ -41,7 +43,7 @@ Public Class ModemTests
             UiThread.Run(Sub()
                              ' No carrier: the timeout text, hang-up, port closed.
                              Using f = StartForm()
-                                 Answer(Dial("999", ""))
+                                 Answer(Dial("999"))
                                  ChooseStep(f, Str("sMenuCfgRemote"))
                                  Assert.Contains(Str("sErrTimeout"), Log(f))
                                  Assert.False(f.SerialPort1.IsOpen)
@@ -73,7 +75,7 @@ Public Class ModemTests
                              ' An empty number only warns; a line without AT is refused.
                              Answer(note, note)
                              d.TeleBox.Text = ""
-                             d.PostText.Text = "ATH" & vbCrLf & "hangup"
+                             d.PostText.Lines = {"ATH", "hangup"}
                              d.OK_Button.PerformClick()
                              Pump(300)
                              Assert.Equal(2, warnings.Count)
@@ -97,7 +99,7 @@ Public Class ModemTests
                                  Answer(Sub(d)
                                             Dim m = DirectCast(d, GalneVia.ModemDialog)
                                             m.PostText.Text = "ATZ"
-                                            Dial("0123456", "")(d)
+                                            Dial("0123456")(d)
                                         End Sub,
                                         ChooseFile(f.OpenFileDialog1, Firmware(UpdateTests.Plain)),
                                         Press(DialogResult.No))

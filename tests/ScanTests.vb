@@ -56,6 +56,10 @@ Public Class ScanTests
         ForgetSettings()
         UiThread.Run(Sub()
                          Using f = StartForm()
+                             ' A right click only opens the context menu.
+                             Dim welcome As String = Log(f)
+                             ClickLog(f, MouseButtons.Right)
+                             Assert.Equal(welcome, Log(f))
                              ClickLog(f)
                              Assert.Contains(Str("sErrNoStation"), Log(f))
                              Assert.Contains("'" & Str("sMenuCfgRemote") & "'", Log(f))

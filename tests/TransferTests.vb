@@ -35,7 +35,8 @@ Public Class TransferTests
             ' The boot pass after the restart, the appendix commands and the backup loaded back.
             Assert.Contains(":083F300000000000FC08000085", received)
             Assert.Contains("*APDX TEST", received)
-            Assert.Contains("!SETUP 1234", received)
+            ' A command shorter than ten characters, then the one after it.
+            Assert.Equal(received.IndexOf("!PING") + 1, received.IndexOf("!SETUP 1234"))
             Assert.Contains("*ADMIN LOAD CONFIG", received)
         End Using
     End Sub
