@@ -3,10 +3,11 @@ Public Class ModemDialog
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
         Dim I As String
 
-        ' Text omits prompt and literal characters, so an untyped mask has length zero. This only
-        ' warns; the command checks still run.
+        ' Text omits prompt and literal characters, so an untyped mask has length zero. The dialog
+        ' then stays open.
         If TeleBox.Text.Length = 0 Then
             MsgBox("Es muss eine korrekte Telefonnummer eingegeben werden", MsgBoxStyle.Exclamation, "Fehler")
+            Exit Sub
         End If
 
         For Each I In PreText.Lines

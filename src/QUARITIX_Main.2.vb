@@ -108,9 +108,9 @@ Partial Public Class QUARITIX_Main
                 MainKey.SetValue("Window Main H", 300, RegistryValueKind.DWord)
                 MainKey.SetValue("Window Main S", FormWindowState.Normal, RegistryValueKind.DWord)
                 MainKey.SetValue("Last Number", LastNum, RegistryValueKind.String)
-                MainKey.GetValue("Pre Modem Command", "", Microsoft.Win32.RegistryValueOptions.DoNotExpandEnvironmentNames)
-                MainKey.GetValue("Post Modem Command", "", Microsoft.Win32.RegistryValueOptions.DoNotExpandEnvironmentNames)
-                MainKey.GetValue("Sta_Address", "", Microsoft.Win32.RegistryValueOptions.DoNotExpandEnvironmentNames)
+                MainKey.SetValue("Pre Modem Command", "", RegistryValueKind.String)
+                MainKey.SetValue("Post Modem Command", "", RegistryValueKind.String)
+                MainKey.SetValue("Sta_Address", "", RegistryValueKind.String)
                 MainKey.Close()
                 dafaultKey.Close()
 
@@ -168,11 +168,12 @@ Partial Public Class QUARITIX_Main
                     PostMDCmd = CStr(RegeditKey.GetValue("Post Modem Command", ""))
                     StaAddr = CStr(RegeditKey.GetValue("Sta_Address", ""))
                     RegeditKey.Close()
-                    OurReg.Close()
                 End If
             End If
         Catch
             ' Cannot access the registry keys (nothing to do anyway)
+        Finally
+            If Not IsNothing(OurReg) Then OurReg.Close()
         End Try
 
         schritt = 1

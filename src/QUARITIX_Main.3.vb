@@ -43,9 +43,9 @@ Partial Public Class QUARITIX_Main
           RichTextBox1.ScrollToCaret()
           Exit Sub
         Else
-          ' The new size comes from AUTOBAUDS, not from AutoBaudrates, so repeated runs keep the
-          ' same length. The extra last slot holds 115200. Example: 4 entries in AUTOBAUDS give 5
-          ' slots.
+          ' The list is built anew from AUTOBAUDS, so repeated runs keep the same rates. The extra
+          ' last slot holds 115200. Example: 4 entries in AUTOBAUDS give 5 slots.
+          AutoBaudrates = AUTOBAUDS.Clone()
           ReDim Preserve AutoBaudrates(AUTOBAUDS.Length)
           AutoBaudrates(AUTOBAUDS.Length) = 115200
           ' Sorted descending so the fastest rate is tried first.
@@ -197,7 +197,7 @@ Partial Public Class QUARITIX_Main
 
                           If v.Contains("OK") Then RichTextBox1.Rtf = Mid(RichTextBox1.Rtf, 1, RichTextBox1.Rtf.LastIndexOf(" ")) & "\cf3 OK  \cf1\par}"
                           If v.Contains("ERROR") Then RichTextBox1.Rtf = Mid(RichTextBox1.Rtf, 1, RichTextBox1.Rtf.LastIndexOf(" ")) & "\cf2 ERROR  \cf1\par}"
-                          If a.Contains("?") Then RichTextBox1.Rtf = Mid(RichTextBox1.Rtf, 1, RichTextBox1.Rtf.LastIndexOf(" ")) & "\line\cf0 " & My.Resources.QUARITIX_WUpStrings.sInfoModemGetRet & ": \cf1" & Split(v, vbCrLf)(1) & "}"
+                          If a.Contains("?") Then RichTextBox1.Rtf = Mid(RichTextBox1.Rtf, 1, RichTextBox1.Rtf.LastIndexOf(" ")) & "\line\cf0 " & My.Resources.QUARITIX_WUpStrings.sInfoModemGetRet & ": \cf1" & Split(v & vbCrLf, vbCrLf)(1) & "}"
                         End If
 
                         RichTextBox1.SelectionStart = RichTextBox1.TextLength
@@ -239,6 +239,10 @@ Partial Public Class QUARITIX_Main
                         PortFound(0).port = port
                         PortFound(0).baud = baud
                         PortFound(0).modem = True
+                        ' -1: not reported, so the transfer keeps the file's settings.
+                        PortFound(0).DeviceAddress = -1
+                        PortFound(0).ProtocolSelect = -1
+                        PortFound(0).InputFlags = -1
 
                         v = v.Substring(v.IndexOf(">") + 1)
                         ' Val reads the leading number with "." as decimal separator and gives 0
@@ -1342,6 +1346,8 @@ Partial Public Class QUARITIX_Main
         Timer1.Enabled = False
         ProgressBar1.Tag = 0
         ProgressBar1.Value = 0
+        ' The modem station that timed out has been hung up and is dialled again.
+        If schritt = 0 Then Exit Sub
 
         ' A level above 0 and below 4.5 aborts before anything is written. Example: 4.4 aborts,
         ' while 4.5 and -1 (level not supported) continue.
@@ -1955,6 +1961,7 @@ Partial Public Class QUARITIX_Main
               ShowCloseButton((Me.Handle), True)
               Me.Cursor = Cursors.Default
 
+              FS.Close()
               Exit Sub
 
             End If

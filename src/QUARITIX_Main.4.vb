@@ -237,8 +237,9 @@ Partial Public Class QUARITIX_Main
         If ComSel.ShowDialog(Me) = DialogResult.OK Then
             DefPort = ComSel.ComboPort.SelectedItem
             If selct Then
-                ' The selected string is converted implicitly to Integer.
-                DefBaud = ComSel.ComboBaud.SelectedItem
+                ' The selected string is converted implicitly to Integer. With none selected the
+                ' saved baud stays.
+                If Not IsNothing(ComSel.ComboBaud.SelectedItem) Then DefBaud = ComSel.ComboBaud.SelectedItem
                 DefParity = ComSel.ComboParity.SelectedIndex
                 DefStopbit = ComSel.ComboStop.SelectedIndex
                 PrefixChars = ComSel.PrefixCharBox.Text
@@ -366,8 +367,8 @@ Partial Public Class QUARITIX_Main
                     ' A segment after a backslash is a decimal code from 0 to 255, sent as that
                     ' character. Trailing text is sent literally, so "\65xy" sends "Axy".
                     ' Non-numeric segments and codes of 256 and above are sent as typed. Code 0
-                    ' needs a leading "0". An empty segment that is not last becomes one
-                    ' backslash, so "a\\b" sends "a\b".
+                    ' needs a leading "0". An empty segment that is neither first nor last becomes
+                    ' one backslash, so "a\\b" sends "a\b".
                     AsciiCodes = Split(Line, "\")
                     lc = AsciiCodes.Length
                     For Each AsciiCode In AsciiCodes
@@ -389,7 +390,7 @@ Partial Public Class QUARITIX_Main
                                 ModemStr = ModemStr + AsciiCode
                             End If
                         Else
-                            If lc > 0 Then
+                            If lc > 0 And lc < AsciiCodes.Length - 1 Then
                                 AsciiCode = "\"
                                 ModemStr = ModemStr + "\\"
                             End If
@@ -473,7 +474,7 @@ Partial Public Class QUARITIX_Main
                         RichTextBox1.Rtf = Mid$(RichTextBox1.Rtf, 1, RichTextBox1.Rtf.LastIndexOf(" ")) + "\cf2 ERROR  \cf1\par}"
                     End If
                     If Line.Contains("?") Then
-                        RichTextBox1.Rtf = Mid$(RichTextBox1.Rtf, 1, RichTextBox1.Rtf.LastIndexOf(" ")) + "\line\cf0 " + My.Resources.QUARITIX_WUpStrings.sInfoModemGetRet + ": \cf1" + Split(ModemStr, vbCrLf)(1) + "\par}"
+                        RichTextBox1.Rtf = Mid$(RichTextBox1.Rtf, 1, RichTextBox1.Rtf.LastIndexOf(" ")) + "\line\cf0 " + My.Resources.QUARITIX_WUpStrings.sInfoModemGetRet + ": \cf1" + Split(ModemStr & vbCrLf, vbCrLf)(1) + "\par}"
                     End If
                 End If
 

@@ -431,9 +431,9 @@ Private ProgrammingFlags As Integer
 ''' DeleteMenu with SC_CLOSE and MF_BYCOMMAND, and DrawMenuBar then redraws the non-client area so
 ''' the change shows.
 ''' </summary>
-Private Declare Function GetSystemMenu Lib "user32" (ByVal hwnd As Long, ByVal bRevert As Long) As Long
-Private Declare Function DeleteMenu Lib "user32" (ByVal hMenu As Long, ByVal nPosition As Long, ByVal wFlags As Long) As Long
-Private Declare Function DrawMenuBar Lib "user32" (ByVal hwnd As Long) As Long
-Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As Long, ByVal wMsg As Long, ByVal wParam As Long, ByVal lParam As Long) As Long
+Private Declare Function GetSystemMenu Lib "user32" (ByVal hwnd As IntPtr, ByVal bRevert As Integer) As IntPtr
+Private Declare Function DeleteMenu Lib "user32" (ByVal hMenu As IntPtr, ByVal nPosition As Integer, ByVal wFlags As Integer) As Integer
+Private Declare Function DrawMenuBar Lib "user32" (ByVal hwnd As IntPtr) As Integer
+Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
 
 End Class

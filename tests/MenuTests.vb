@@ -43,7 +43,7 @@ Public Class MenuTests
                                             c.AddressBox.Text = ""
                                             c.ComboPort.SelectedItem = "/dev/ttyUSB10"
                                             c.ComboBaud.SelectedItem = "19200"
-                                            c.PreCmdBox.Lines = {"x\65y\13", "a\\b\13"}
+                                            c.PreCmdBox.Lines = {"x\65y\13", "a\\b\13", "\65b\13"}
                                             c.OK_Button.PerformClick()
                                         End Sub)
                                  f.SchnittstelleManuellToolStripMenuItem.PerformClick()
@@ -54,11 +54,12 @@ Public Class MenuTests
                          End Sub)
             Assert.Contains("xAy", station.Received)
             Assert.Contains("a\b", station.Received)
+            Assert.Contains("Ab", station.Received)
         End Using
         Using key = Settings()
             Assert.Equal("/dev/ttyUSB10", key.GetValue("Default_COM"))
             Assert.Equal(19200, key.GetValue("Default_Baud"))
-            Assert.Equal("x\65y\13" & vbCrLf & "a\\b\13", key.GetValue("Pre Commands"))
+            Assert.Equal("x\65y\13" & vbCrLf & "a\\b\13" & vbCrLf & "\65b\13", key.GetValue("Pre Commands"))
             Assert.Equal("", key.GetValue("Sta_Address"))
         End Using
     End Sub

@@ -72,16 +72,19 @@ Public Class ModemTests
                                                                warnings.Add(CStr(text.GetValue(m)))
                                                                m.DialogResult = DialogResult.OK
                                                            End Sub
-                             ' An empty number only warns; a line without AT is refused.
+                             ' An empty number and a line without AT are each refused with a warning.
                              Answer(note, note)
                              d.TeleBox.Text = ""
+                             d.PostText.Text = "ATH"
+                             d.OK_Button.PerformClick()
+                             Assert.NotEqual(DialogResult.OK, d.DialogResult)
+                             d.TeleBox.Text = "42"
                              d.PostText.Lines = {"ATH", "hangup"}
                              d.OK_Button.PerformClick()
                              Pump(300)
                              Assert.Equal(2, warnings.Count)
                              Assert.Contains("AT", warnings(1))
                              Assert.NotEqual(DialogResult.OK, d.DialogResult)
-                             d.TeleBox.Text = "42"
                              d.PostText.Text = "ATH"
                              d.OK_Button.PerformClick()
                              Assert.Equal(DialogResult.OK, d.DialogResult)
@@ -117,6 +120,26 @@ Public Class ModemTests
             Dim received As List(Of String) = modem.Received
             Assert.Contains("ATH", received)
             Assert.Equal("ATZ", received.Last())
+            ' The station reported no address, input flags or protocol select: the file's values stay.
+            Assert.Contains(":10C3300011111111111111111111111111111111ED", received)
+            Assert.Contains(":10C3600011111111111111111111111111111111BD", received)
+        End Using
+        ' More than 25 seconds between step 3 and step 4: hang up, and no transfer begins.
+        Using modem As New StandIn("/dev/ttyUSB10", "mode=modem")
+            UiThread.Run(Sub()
+                             Using f = StartForm()
+                                 Answer(Dial("0123456"), ChooseFile(f.OpenFileDialog1, Firmware(UpdateTests.Plain)), Press(DialogResult.No))
+                                 ChooseStep(f, Str("sMenuCfgRemote"))
+                                 NextStep(f)
+                                 NextStep(f)
+                                 Pump(26500)
+                                 Dim shown As String = NextStep(f)
+                                 Assert.Contains(Str("sUpdateModeTimeOut"), shown)
+                                 Assert.Contains(Str("sHangup") & "...OK", shown)
+                                 Assert.DoesNotContain(Str("sTranBegin"), shown)
+                             End Using
+                         End Sub)
+            Assert.Contains("ATH", modem.Received)
         End Using
     End Sub
 End Class
