@@ -89,17 +89,17 @@ Public Class ComChoice
     End Sub
 
     Private Sub AddressBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles AddressBox.KeyPress
-        Dim xByte As Integer
-        xByte = Asc(e.KeyChar)
+        Dim KeyCode As Integer
+        KeyCode = Asc(e.KeyChar)
         ' Accepts only digits (character codes 48 to 57) and space. Because And binds tighter than
         ' Or, the space test stands on its own.
-        If xByte >= 48 And xByte <= 57 Or xByte = 32 Then
+        If KeyCode >= 48 And KeyCode <= 57 Or KeyCode = 32 Then
             ' Three characters are already present, so a fourth digit or space is rejected.
             ' Backspace skips this branch and can still delete.
             If Len(AddressBox.Text) > 2 Then e.Handled = True
         Else
             ' Code 8 is backspace, which is let through so entries can be erased.
-            If xByte <> &H8 Then
+            If KeyCode <> &H8 Then
                 e.Handled = True
             End If
         End If

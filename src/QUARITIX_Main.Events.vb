@@ -80,9 +80,9 @@ Partial Public Class QUARITIX_Main
         SavePath = "C:\"
         LastNum = ""
         Dim OurReg As RegistryKey
-        Dim dafaultKey As RegistryKey
+        Dim CompanyKey As RegistryKey
         Dim MainKey As RegistryKey
-        Dim CMenKey2 As ToolStripMenuItem
+        Dim AutoDetectItem As ToolStripMenuItem
         ' Check for existence of specific key and create it if required
         Try
             ' Windows Software
@@ -91,7 +91,7 @@ Partial Public Class QUARITIX_Main
             ' present (read settings).
             If IsNothing(OurReg) Then
                 ' Create our key, set default values
-                dafaultKey = Registry.CurrentUser.CreateSubKey("Software\Ralralia GmbH", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
+                CompanyKey = Registry.CurrentUser.CreateSubKey("Software\Ralralia GmbH", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
                 MainKey = Registry.CurrentUser.CreateSubKey("Software\Ralralia GmbH\GalneVia", Microsoft.Win32.RegistryKeyPermissionCheck.ReadWriteSubTree)
                 MainKey.SetValue("Default_COM", DefPort, RegistryValueKind.String)        ' Setting
                 MainKey.SetValue("Default_Baud", DefBaud, RegistryValueKind.DWord)         ' Setting
@@ -112,7 +112,7 @@ Partial Public Class QUARITIX_Main
                 MainKey.SetValue("Post Modem Command", "", RegistryValueKind.String)
                 MainKey.SetValue("Sta_Address", "", RegistryValueKind.String)
                 MainKey.Close()
-                dafaultKey.Close()
+                CompanyKey.Close()
 
             Else
                 ' Read values
@@ -200,10 +200,9 @@ Partial Public Class QUARITIX_Main
         RichTextBox1.ZoomFactor = 1.0
         Me.RichTextBox1.Cursor = Cursors.Hand
 
-        CMenKey2 = New ToolStripMenuItem
         ' Index 2 must be a ToolStripMenuItem. Its check mark shows the RecognizeAll setting.
-        CMenKey2 = ContextMenuStrip1.Items(2)
-        CMenKey2.Checked = RecognizeAll
+        AutoDetectItem = ContextMenuStrip1.Items(2)
+        AutoDetectItem.Checked = RecognizeAll
 
         ' Initial step 1
         ContextMenuStrip1.Items(0).Enabled = True

@@ -130,7 +130,7 @@ Partial Public Class QUARITIX_Main
 
 #End Region
 #Region "   Handlers"
-    Private Sub TextSpeichernToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles LogSpeichernToolStripMenuItem.Click
+    Private Sub LogSpeichernToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles LogSpeichernToolStripMenuItem.Click
         SaveFileDialog1.FileName = "*.rtf"
         SaveFileDialog1.DefaultExt = "*.rtf"
         SaveFileDialog1.CheckPathExists = True
@@ -199,14 +199,14 @@ Partial Public Class QUARITIX_Main
 #End Region
 #Region "   Dialogs"
     ''' <summary>
-    ''' With selct True the full settings dialog is shown, with an AUTO port entry. With False only
-    ''' a port is picked, baud is disabled and the first port is preselected.
+    ''' With FullSettings True the full settings dialog is shown, with an AUTO port entry. With False
+    ''' only a port is picked, baud is disabled and the first port is preselected.
     ''' </summary>
-    Private Function SelectCom(ByVal SelectablePorts As String(), ByVal selct As Boolean) As DialogResult
+    Private Function SelectCom(ByVal SelectablePorts As String(), ByVal FullSettings As Boolean) As DialogResult
         Dim ComSel As New ComChoice
         ComSel.ComboPort.Items.AddRange(SelectablePorts)
         ComSel.ComboPort.Sorted = True
-        If selct Then
+        If FullSettings Then
             ComSel.ComboPort.Items.Add("AUTO")
             ' AUTO is the default when no port has been saved.
             If IsNothing(DefPort) Then DefPort = "AUTO"
@@ -236,7 +236,7 @@ Partial Public Class QUARITIX_Main
         End If
         If ComSel.ShowDialog(Me) = DialogResult.OK Then
             DefPort = ComSel.ComboPort.SelectedItem
-            If selct Then
+            If FullSettings Then
                 ' The selected string is converted implicitly to Integer. With none selected the
                 ' saved baud stays.
                 If Not IsNothing(ComSel.ComboBaud.SelectedItem) Then DefBaud = ComSel.ComboBaud.SelectedItem
@@ -261,7 +261,7 @@ Partial Public Class QUARITIX_Main
                 End If
             End If
             SelectCom = Windows.Forms.DialogResult.OK
-            If selct Then
+            If FullSettings Then
                 Try
                     Dim sk2 As RegistryKey
                     ' Parity and stop are written as strings although they are held as Integer.
@@ -325,8 +325,8 @@ Partial Public Class QUARITIX_Main
     Private Function SendModem(ByVal ATCommand As String, ByVal Delay As Integer, ByVal Repeat As Integer) As String
         Dim reply As String = ""
         Dim rep As Integer
-        Dim trys As Integer
-        trys = 3
+        Dim tries As Integer
+        tries = 3
         Do
             rep = Repeat
             SerialPort1.Write(ATCommand + vbCrLf)
@@ -339,8 +339,8 @@ Partial Public Class QUARITIX_Main
                 If SerialPort1.BytesToRead > 0 Then reply = SerialPort1.ReadExisting
                 rep -= 1
             Loop While reply = "" And rep > 0
-            trys -= 1
-        Loop While reply = "" And trys > 0
+            tries -= 1
+        Loop While reply = "" And tries > 0
         SendModem = reply
     End Function
 
