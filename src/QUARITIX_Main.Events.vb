@@ -48,11 +48,9 @@ Partial Public Class QUARITIX_Main
         Dim hSysMenu As Long
 
         If bShowButton = False Then
-            Const SC_CLOSE As Long = &HF060&
-
             hSysMenu = GetSystemMenu(hWnd, False)
             If hSysMenu Then
-                DeleteMenu(hSysMenu, SC_CLOSE, 0)
+                DeleteMenu(hSysMenu, SC_CLOSE, MF_BYCOMMAND)
             End If
         Else
             ' Passing True resets the window menu to its default, which brings Close back.
@@ -180,8 +178,8 @@ Partial Public Class QUARITIX_Main
         InProgress = False
         CancelProgress = False
         ProgressBar1.Tag = 0
-        ' Sends message &H410 with 1 to the progress bar control.
-        SendMessage(ProgressBar1.Handle, &H410, 1, 0)
+        ' Message &H410 (PBM_SETSTATE) shows the progress bar green.
+        SendMessage(ProgressBar1.Handle, &H410, PROG_BAR_COL_GREEN, 0)
         ' -1 and PFindex = -1 below mark that no transmission or entry is selected yet.
         transmission = -1
         RichTextBox1.Clear()

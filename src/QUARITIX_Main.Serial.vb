@@ -375,7 +375,7 @@ Partial Public Class QUARITIX_Main
                         lc -= 1
                         If AsciiCode.Length > 0 Then
                             i = Val(AsciiCode)
-                            If (i > 0 And i < PGM_FLG_PRGPROG) Or (i = 0 And AsciiCode.StartsWith("0")) Then
+                            If (i > 0 And i < 256) Or (i = 0 And AsciiCode.StartsWith("0")) Then
                                 AsciiChr = Chr(i)
                                 ModemStr = ModemStr + "<" + i.ToString + ">"
                                 For c As Integer = 0 To AsciiCode.Length - 1

@@ -943,7 +943,7 @@ Partial Public Class QUARITIX_Main
               If PortFound(PFindex).BootBuildnum = 9999 Then
                 If PortFound(PFindex).MicroVersion < VerMinBoot Then
                   v &= My.Resources.QUARITIX_WUpStrings.sYES
-                  ProgrammingFlags = ProgrammingFlags Or 4
+                  ProgrammingFlags = ProgrammingFlags Or PGM_FLG_BOOT
                 Else
                   v &= My.Resources.QUARITIX_WUpStrings.sNO
                 End If
@@ -951,7 +951,7 @@ Partial Public Class QUARITIX_Main
               Else
                 If PortFound(PFindex).BootBuildnum < FileBootBuildnum Then
                   v &= My.Resources.QUARITIX_WUpStrings.sYES
-                  ProgrammingFlags = ProgrammingFlags Or 4
+                  ProgrammingFlags = ProgrammingFlags Or PGM_FLG_BOOT
                 Else
                   v &= My.Resources.QUARITIX_WUpStrings.sNO
                 End If
@@ -964,13 +964,13 @@ Partial Public Class QUARITIX_Main
               If VerFile > 10 Or VerFile < 1 Then
                 If PortFound(PFindex).MicroVersion < VerMinProg Then
                   v &= My.Resources.QUARITIX_WUpStrings.sYES
-                  ProgrammingFlags = ProgrammingFlags Or 1
+                  ProgrammingFlags = ProgrammingFlags Or PGM_FLG_PROG
                 Else
                   v &= My.Resources.QUARITIX_WUpStrings.sNO
                 End If
               ElseIf PortFound(PFindex).MicroVersion < VerFile Then
                 v &= My.Resources.QUARITIX_WUpStrings.sYES
-                ProgrammingFlags = ProgrammingFlags Or 1
+                ProgrammingFlags = ProgrammingFlags Or PGM_FLG_PROG
               Else
                 v &= My.Resources.QUARITIX_WUpStrings.sNO
               End If
@@ -978,7 +978,7 @@ Partial Public Class QUARITIX_Main
               v &= ", Defs = "
               If PortFound(PFindex).MicroVersion < VerMinDefs Then
                 v &= My.Resources.QUARITIX_WUpStrings.sYES
-                ProgrammingFlags = ProgrammingFlags Or 2
+                ProgrammingFlags = ProgrammingFlags Or PGM_FLG_DEFS
               Else
                 v &= My.Resources.QUARITIX_WUpStrings.sNO
               End If
@@ -986,7 +986,7 @@ Partial Public Class QUARITIX_Main
               v &= ", Appendix = "
               If PortFound(PFindex).MicroVersion < VerMinApdx Then
                 v &= My.Resources.QUARITIX_WUpStrings.sYES
-                ProgrammingFlags = ProgrammingFlags Or 8
+                ProgrammingFlags = ProgrammingFlags Or PGM_FLG_APDX
               Else
                 v &= My.Resources.QUARITIX_WUpStrings.sNO
               End If
@@ -999,7 +999,7 @@ Partial Public Class QUARITIX_Main
 
               ' Defs would overwrite the station settings, so a backup on the station is offered
               ' first.
-              If (ProgrammingFlags And 2) Then
+              If (ProgrammingFlags And PGM_FLG_DEFS) Then
                 ' OkCancel Or AbortRetryIgnore is 1 Or 2 = 3 (YesNoCancel), and Critical Or
                 ' Question is 16 Or 32 = 48 (Exclamation). Yes saves a backup, Cancel aborts, and
                 ' No continues without a backup.
@@ -1048,13 +1048,13 @@ Partial Public Class QUARITIX_Main
               End If
 
               ' Drops the phase bits left from an earlier load before marking the program phase.
-              ProgrammingFlags = ProgrammingFlags And Not &HF00
+              ProgrammingFlags = ProgrammingFlags And Not PGM_FLG_STEPMASK
               ProgrammingFlags = ProgrammingFlags Or PGM_FLG_PRGPROG
 
               ' When defs are not sent, their lines are removed from the progress maximum.
               ' Example: 800 lines with 120 defs gives 680.
-              If ProgrammingFlags And 1 Then
-                If (ProgrammingFlags And 2) = 0 Then
+              If ProgrammingFlags And PGM_FLG_PROG Then
+                If (ProgrammingFlags And PGM_FLG_DEFS) = 0 Then
                   LenFile -= LenDefs
                 End If
               Else
@@ -1063,12 +1063,12 @@ Partial Public Class QUARITIX_Main
                 ' Declining the program update leaves a defs-only or boot-only pass. When neither
                 ' is needed the step is abandoned.
                 If i = vbNo Then
-                  ProgrammingFlags = ProgrammingFlags And Not &H100
-                  If ProgrammingFlags And 2 Then
+                  ProgrammingFlags = ProgrammingFlags And Not PGM_FLG_PRGPROG
+                  If ProgrammingFlags And PGM_FLG_DEFS Then
                     LenFile = LenDefs
                     ProgrammingFlags = ProgrammingFlags Or PGM_FLG_PRGDEFS
 
-                  ElseIf ProgrammingFlags And 4 Then
+                  ElseIf ProgrammingFlags And PGM_FLG_BOOT Then
                     LenFile = LenBoot
                     ProgrammingFlags = ProgrammingFlags Or PGM_FLG_PRGBOOT
 
@@ -1077,7 +1077,7 @@ Partial Public Class QUARITIX_Main
 
                   End If
 
-                ElseIf (ProgrammingFlags And 2) = 0 Then
+                ElseIf (ProgrammingFlags And PGM_FLG_DEFS) = 0 Then
                   LenFile -= LenDefs
 
                 End If
@@ -1508,18 +1508,18 @@ Partial Public Class QUARITIX_Main
             v = FS.ReadLine()
 
             If IsNothing(v) = False Then
-              ' A "*" line is sent as DLE SOH. Message 0x410 is PBM_SETSTATE (WM_USER + 16); state
-              ' 1 is normal, 2 error and 3 paused. These colour the bar for program, boot and defs
-              ' records.
+              ' A "*" line is sent as DLE SOH. Message 0x410 is PBM_SETSTATE (WM_USER + 16); its
+              ' states normal, error and paused show the bar green, red and yellow, for program,
+              ' boot and defs records.
               If v.StartsWith("*") Then
                 u &= sDLE_SOH
-                SendMessage(ProgressBar1.Handle, &H410, 1, 0)
+                SendMessage(ProgressBar1.Handle, &H410, PROG_BAR_COL_GREEN, 0)
 
               Else
                 If v.StartsWith(":") Then
-                  ' During the defs or appendix phase, program records are replaced by "-". A line
+                  ' During the defs or boot phase, program records are replaced by "-". A line
                   ' not starting with ":" is never sent but still counts toward the progress.
-                  If ProgrammingFlags And &H600 Then
+                  If ProgrammingFlags And (PGM_FLG_PRGDEFS Or PGM_FLG_PRGBOOT) Then
                     'Defs-Flag nehmen, da immer in einem Durchlauf geladen wird
                     'Apdx-Flag nehmen, da immer mit Defs geladen wird
                     v = "-"
@@ -1534,7 +1534,7 @@ Partial Public Class QUARITIX_Main
                     v = ":" & v.Substring(1)
 
                     If (ProgrammingFlags And PGM_FLG_ACCBOOT) = 0 Then
-                      SendMessage(ProgressBar1.Handle, &H410, 2, 0)
+                      SendMessage(ProgressBar1.Handle, &H410, PROG_BAR_COL_RED, 0)
                       ProgrammingFlags = ProgrammingFlags Or PGM_FLG_ACCBOOT
                       Wait(100)
                     End If
@@ -1546,14 +1546,14 @@ Partial Public Class QUARITIX_Main
                 ' flag 2 is clear. The defs records themselves are only turned into ":" records
                 ' when flag 2 is set.
                 If v.StartsWith("'") Then
-                  If ProgrammingFlags And 2 Then
+                  If ProgrammingFlags And PGM_FLG_DEFS Then
                     v = ":" & v.Substring(1)
                   End If
 
                   If (ProgrammingFlags And PGM_FLG_ACCDEFS) = 0 Then
-                    SendMessage(ProgressBar1.Handle, &H410, 3, 0)
+                    SendMessage(ProgressBar1.Handle, &H410, PROG_BAR_COL_YELLOW, 0)
                     h = ProgressBar1.Value
-                    ProgrammingFlags = ProgrammingFlags And Not &HF00
+                    ProgrammingFlags = ProgrammingFlags And Not PGM_FLG_STEPMASK
                     ProgrammingFlags = ProgrammingFlags Or PGM_FLG_PRGDEFS
                     ProgrammingFlags = ProgrammingFlags Or PGM_FLG_ACCDEFS
                     ProgressBar1.Value = h
@@ -1586,7 +1586,7 @@ Partial Public Class QUARITIX_Main
                       ' the station keeps its current protocol and serial line settings. The first
                       ' data byte (characters 9-10) gets the protocol. Data bytes 4-7 get the baud
                       ' rate and bytes 8-11 the line format.
-                      If e >= &H78000 And e < (&H78000 + 8) Then
+                      If e >= QUARITIX_DEFS_0200__UART_Cfg And e < (QUARITIX_DEFS_0200__UART_Cfg + 8) Then
                         'Protokoll / BaudRate
                         h = PortFound(PFindex).ProtocolSelect
 
@@ -1634,7 +1634,7 @@ Partial Public Class QUARITIX_Main
                         ' record: 9 header characters plus two per byte of offset. For a 16-byte
                         ' record starting at 0x7C330 the offset is 12 bytes, so j = 9 + 24 = 33,
                         ' the last four data bytes.
-                        j = &H7C33C - e
+                        j = QUARITIX_DEFS_0200__iDevAddr - e
                         j = 9 + (j * 2)
 
                         ' Values are written little-endian like the baud rate. A value of 0 is
@@ -1656,7 +1656,7 @@ Partial Public Class QUARITIX_Main
                         ' holds the capabilities and operation-day fields. Each edit works on the
                         ' already edited v and checksums again, so the last ChecksumLine covers
                         ' all of them.
-                        j = &H7C344 - e
+                        j = QUARITIX_DEFS_0200__iDevVersion - e
                         j = 9 + (j * 2)
 
                         h = PortFound(PFindex).DeviceVersion
@@ -1673,7 +1673,7 @@ Partial Public Class QUARITIX_Main
                       If e > &H7C338 And e < (&H7C338 + 20) Then
                         ' For a record starting at 0x7C340: j = 9 + 2 × 8 = 25. A value of 0 or -1
                         ' keeps the file default.
-                        j = &H7C348 - e
+                        j = QUARITIX_DEFS_0200__iDevCaps - e
                         j = 9 + (j * 2)
 
                         h = PortFound(PFindex).DeviceCaps
@@ -1689,7 +1689,7 @@ Partial Public Class QUARITIX_Main
                       'Operation Days
                       If e > &H7C33C And e < (&H7C33C + 20) Then
                         ' For a record starting at 0x7C340: j = 9 + 2 × 12 = 33.
-                        j = &H7C34C - e
+                        j = QUARITIX_DEFS_0200__iOpDays - e
                         j = 9 + (j * 2)
 
                         h = PortFound(PFindex).OperationDays
@@ -1705,7 +1705,7 @@ Partial Public Class QUARITIX_Main
                       'Abgleichnummer
                       If e > &H7C340 And e < (&H7C340 + 20) Then
                         ' For a record starting at 0x7C350 the field is at its start: j = 9.
-                        j = &H7C350 - e
+                        j = QUARITIX_DEFS_0200__iAbglNum - e
                         j = 9 + (j * 2)
 
                         h = PortFound(PFindex).Abgleichnummer
@@ -1722,7 +1722,7 @@ Partial Public Class QUARITIX_Main
                       If e > &H7C350 And e < (&H7C350 + 20) Then
                         ' For a record starting at 0x7C360: j = 9. Zero is written, and only -1
                         ' keeps the file default.
-                        j = &H7C360 - e
+                        j = QUARITIX_DEFS_0200__ADMIN_Flags - e
                         j = 9 + (j * 2)
 
                         h = PortFound(PFindex).InputFlags
@@ -1739,7 +1739,7 @@ Partial Public Class QUARITIX_Main
                       If e > &H7C358 And e < (&H7C358 + 20) Then
                         ' For a record starting at 0x7C360: j = 9 + 2 × 8 = 25. This is the same
                         ' record as the input flags, edited after them.
-                        j = &H7C368 - e
+                        j = QUARITIX_DEFS_0200__ADMIN_ProtSel - e
                         j = 9 + (j * 2)
 
                         h = PortFound(PFindex).ProtocolSelect
@@ -1792,18 +1792,18 @@ Partial Public Class QUARITIX_Main
                 SerialPort1.DiscardOutBuffer()
                 v = ""
                 ' i is reset for every file line, so each pass sends exactly one line and asks for
-                ' i × 2 = 2 characters, one DLE answer. ChrW(16) is the ASCII DLE character. All
-                ' sDLE_* strings are matched on their first two characters, DLE plus a code.
-                v = TalkQUARITIX(PrefixChars & u, ChrW(16), (i * 2), 10000, 1)
+                ' i × 2 = 2 characters, one DLE answer. All sDLE_* strings are matched on their
+                ' first two characters, DLE plus a code.
+                v = TalkQUARITIX(PrefixChars & u, sDLE, (i * 2), 10000, 1)
 
-                If v.Contains(ChrW(16)) Then
-                  j = v.IndexOf(ChrW(16))
+                If v.Contains(sDLE) Then
+                  j = v.IndexOf(sDLE)
                   v = v.Substring(j)
 
                   ' Walks every DLE pair in the answer. Recognised pairs are removed two
                   ' characters at a time. A trailing lone DLE empties the buffer, so the loop
                   ' always ends.
-                  Do While v.Contains(ChrW(16)) And v.Length >= 2
+                  Do While v.Contains(sDLE) And v.Length >= 2
                     ' On DLE XOFF the answer is read further until an ACK arrives, and that ACK is
                     ' counted on a later pass of this loop.
                     If String.Compare(v, 0, sDLE_XOFF, 0, 2) = 0 Then       'Repeat Request
@@ -1838,8 +1838,8 @@ Partial Public Class QUARITIX_Main
 
                     'DLE nur aus Puffer löschen wenn es nicht Bestandteil DLE-ACKs ist
                     If k = 0 Or k > 5 Then
-                      If v.IndexOf(ChrW(16)) < v.Length - 1 Then
-                        v = v.Remove(v.IndexOf(ChrW(16)), 2)
+                      If v.IndexOf(sDLE) < v.Length - 1 Then
+                        v = v.Remove(v.IndexOf(sDLE), 2)
 
                       Else
                         v = ""
@@ -1861,7 +1861,7 @@ Partial Public Class QUARITIX_Main
                   ' No DLE at all costs one attempt. "NO CARRIER" in the extra read ends the modem
                   ' transfer at once with c = 0.
                   c -= 1
-                  v &= TalkQUARITIX(PrefixChars & "", ChrW(16), 1, 1000, 1)
+                  v &= TalkQUARITIX(PrefixChars & "", sDLE, 1, 1000, 1)
                   If v.Contains("NO CARRIER") Then c = 0
 
                 End If
@@ -1876,8 +1876,8 @@ Partial Public Class QUARITIX_Main
               ' mismatch. A mismatch sets c = 0 so the common failure branch below runs.
               v = TalkQUARITIX(PrefixChars & "!" & StaAddr & "CRC" & CR, sDLE_SYN, 1, 5000, 3)
 
-              If v.Contains(ChrW(16)) And v.Length >= 2 Then
-                j = v.IndexOf(ChrW(16))
+              If v.Contains(sDLE) And v.Length >= 2 Then
+                j = v.IndexOf(sDLE)
 
                 If String.Compare(v, j, sDLE_SYN, 0, 2) = 0 Then       'QUARITIX-CRC-OK
                   RichTextBox1.Rtf = Mid(RichTextBox1.Rtf, 1, RichTextBox1.Rtf.LastIndexOf("\")) & "{\pict\wmetafile8\picw847\pich847\picwgoal480\pichgoal480 0100090000036a01000000004101000000000400000003010800050000000b0200000000050000000c0220002000030000001e000400000007010400040000000701040041010000410b2000cc00200020000000000020002000000000002800000020000000200000000100040000000000000000000000000000000000000000000000000000000000ffffff00ff00000080000000c0c0c00000000000000000000000000000000000000000000000000000000000000000000000000000000000000000001111111111111111000111111111111111111111111111103330111111111111111111111111110322230111111111111111111111111102222301111111111111111111111111022223011111111111111111111111110222230111111111111111111111111102422301111111111111111111111111021223011111111111111111111111110212230111111111111111111111111102122301111111111111111111111111021223011111111111111111111111110212230111111111111111111111111102122301111111111111111111111111021223011111111111111111111111110212230111111111111111111111111102122301111111111111111111111111021223011111111111111111111111110212230111111111111111111111111102122301111111111111111111111111021223011111111111111111111111110242230111111111111111111111111102242301111111111111111111111111102230111111111111111111111111111100011111111111111111111111111111111111111111111111111111111111110001111111111111111111111111111033301111111111111111111111111103222301111111111111111111111111024223011111111111111111111111110214230111111111111111111111111110223011111111111111111111111111110001111111111111040000002701ffff030000000000}\cf3\b " & My.Resources.QUARITIX_WUpStrings.sCRCok & ". \b0\cf1\par\line\par}"
@@ -1999,13 +1999,13 @@ Partial Public Class QUARITIX_Main
           ' Phase chaining after a finished pass. When a boot update is wanted and has not run
           ' yet, the boot pass follows. After the boot pass, the appendix commands follow if flag
           ' 8 is set. The appendix is only reached after a boot pass.
-          If ProgrammingFlags And 4 Then
+          If ProgrammingFlags And PGM_FLG_BOOT Then
             If ProgrammingFlags And PGM_FLG_PRGBOOT Then
-              If ProgrammingFlags And 8 Then
+              If ProgrammingFlags And PGM_FLG_APDX Then
                 ProgrammingFlags = ProgrammingFlags Or PGM_FLG_PRGAPDX
                 ' Clears flags 1, 2 and 4 and keeps the phase bits, so only the appendix stays
                 ' pending. Example: 1 Or 4 Or 8 becomes 8.
-                ProgrammingFlags = (ProgrammingFlags And Not 7) Or 8
+                ProgrammingFlags = (ProgrammingFlags And Not (PGM_FLG_PROG Or PGM_FLG_DEFS Or PGM_FLG_BOOT)) Or PGM_FLG_APDX
 
                 RichTextBox1.Rtf = Mid(RichTextBox1.Rtf, 1, RichTextBox1.Rtf.LastIndexOf("\")) & "\cf0 " & My.Resources.QUARITIX_WUpStrings.sUpdateDefs & " " & My.Resources.QUARITIX_WUpStrings.sWaitingForStationRestart & "  \par\par}"
                 RichTextBox1.SelectionStart = RichTextBox1.TextLength
@@ -2015,7 +2015,7 @@ Partial Public Class QUARITIX_Main
                 ProgressBar1.Tag = 1
                 ProgressBar1.Value = 0
                 ProgressBar1.Maximum = 30
-                SendMessage(ProgressBar1.Handle, &H410, 1, 0)
+                SendMessage(ProgressBar1.Handle, &H410, PROG_BAR_COL_GREEN, 0)
                 elapsedTime = 0
                 Timer1.Interval = 1000
                 Timer1.Enabled = True
@@ -2052,7 +2052,7 @@ Partial Public Class QUARITIX_Main
                   RichTextBox1.Rtf = Mid(RichTextBox1.Rtf, 1, RichTextBox1.Rtf.LastIndexOf(" ") + 1) & "\cf3 OK \cf1\par\par}"
                   RichTextBox1.SelectionStart = RichTextBox1.TextLength
                   RichTextBox1.ScrollToCaret()
-                  SendMessage(ProgressBar1.Handle, &H410, 1, 0)
+                  SendMessage(ProgressBar1.Handle, &H410, PROG_BAR_COL_GREEN, 0)
                   Wait(10)
                   k = 0
                   FS = New StreamReader(OpenFileDialog1.FileName)
@@ -2178,7 +2178,7 @@ Partial Public Class QUARITIX_Main
               ProgrammingFlags = ProgrammingFlags Or PGM_FLG_PRGBOOT
               ' Keeps flag 4 and the phase bits, drops 1 and 2, and marks the boot phase. Example:
               ' 1 Or 4 becomes 4.
-              ProgrammingFlags = (ProgrammingFlags And Not 3) Or 4
+              ProgrammingFlags = (ProgrammingFlags And Not (PGM_FLG_PROG Or PGM_FLG_DEFS)) Or PGM_FLG_BOOT
 
               RichTextBox1.Rtf = Mid(RichTextBox1.Rtf, 1, RichTextBox1.Rtf.LastIndexOf("\")) & "\cf0 " & My.Resources.QUARITIX_WUpStrings.sUpdateBoot & " " & My.Resources.QUARITIX_WUpStrings.sWaitingForStationRestart & "  \par\par}"
               RichTextBox1.SelectionStart = RichTextBox1.TextLength
@@ -2188,7 +2188,7 @@ Partial Public Class QUARITIX_Main
               ProgressBar1.Tag = 1
               ProgressBar1.Value = 0
               ProgressBar1.Maximum = 30
-              SendMessage(ProgressBar1.Handle, &H410, 1, 0)
+              SendMessage(ProgressBar1.Handle, &H410, PROG_BAR_COL_GREEN, 0)
               elapsedTime = 0
               Timer1.Interval = 1000
               Timer1.Enabled = True
@@ -2340,7 +2340,7 @@ Partial Public Class QUARITIX_Main
                 Else
                   j += 1
                 End If
-              Loop Until v.Contains("|") Or v.Contains(ChrW(16)) Or j > 30
+              Loop Until v.Contains("|") Or v.Contains(sDLE) Or j > 30
 
             Else
               ' 99 is above 30, so a missing first answer, or declining at 1998, also shows
@@ -2402,7 +2402,7 @@ Partial Public Class QUARITIX_Main
         ProgressBar1.Tag = 0
         ProgressBar1.Value = 0
         ProgressBar1.Maximum = 30
-        SendMessage(ProgressBar1.Handle, &H410, 1, 0)
+        SendMessage(ProgressBar1.Handle, &H410, PROG_BAR_COL_GREEN, 0)
         elapsedTime = 0
         Timer1.Interval = 1000
         Timer1.Enabled = False
@@ -2448,7 +2448,7 @@ Partial Public Class QUARITIX_Main
         ProgressBar1.Tag = 1
         ProgressBar1.Value = 0
         ProgressBar1.Maximum = 30
-        SendMessage(ProgressBar1.Handle, &H410, 1, 0)
+        SendMessage(ProgressBar1.Handle, &H410, PROG_BAR_COL_GREEN, 0)
         elapsedTime = 0
         Timer1.Interval = 1000
         Timer1.Enabled = True
