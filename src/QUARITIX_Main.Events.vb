@@ -44,12 +44,12 @@ Partial Public Class QUARITIX_Main
     ''' <summary>
     ''' The sender passes False to remove Close from the window menu and True to restore it.
     ''' </summary>
-    Public Sub ShowCloseButton(ByVal hWnd As Long, ByVal bShowButton As Boolean)
-        Dim hSysMenu As Long
+    Public Sub ShowCloseButton(ByVal hWnd As IntPtr, ByVal bShowButton As Boolean)
+        Dim hSysMenu As IntPtr
 
         If bShowButton = False Then
             hSysMenu = GetSystemMenu(hWnd, False)
-            If hSysMenu Then
+            If hSysMenu <> IntPtr.Zero Then
                 DeleteMenu(hSysMenu, SC_CLOSE, MF_BYCOMMAND)
             End If
         Else
@@ -359,16 +359,16 @@ Partial Public Class QUARITIX_Main
         chk = 0
         If s.Length > 9 Then
             ' remove existing checksum and get length
-            d = System.Convert.ToInt32(CStr(s.Chars(1)) & CStr(s.Chars(2)), 16)
-            chk = d + System.Convert.ToByte(CStr(s.Chars(3)) & CStr(s.Chars(4)), 16)
-            chk = chk + System.Convert.ToByte(CStr(s.Chars(5)) & CStr(s.Chars(6)), 16)
-            chk = chk + System.Convert.ToByte(CStr(s.Chars(7)) & CStr(s.Chars(8)), 16)
+            d = System.Convert.ToInt32(s.Chars(1) & s.Chars(2), 16)
+            chk = d + System.Convert.ToByte(s.Chars(3) & s.Chars(4), 16)
+            chk = chk + System.Convert.ToByte(s.Chars(5) & s.Chars(6), 16)
+            chk = chk + System.Convert.ToByte(s.Chars(7) & s.Chars(8), 16)
             ChecksumLine = s.Substring(0, 9)
             i = 9
             ' s must hold 9 + 2*count hex characters, or Chars(i) throws. Every pair must be valid
             ' hex, or Convert throws.
             While d <> 0
-                chk = chk + System.Convert.ToByte(CStr(s.Chars(i)) & CStr(s.Chars(i + 1)), 16)
+                chk = chk + System.Convert.ToByte(s.Chars(i) & s.Chars(i + 1), 16)
                 ChecksumLine = ChecksumLine & (s.Substring(i, 2))
                 i = i + 2
                 d = d - 1

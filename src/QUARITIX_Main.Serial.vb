@@ -101,8 +101,6 @@ Partial Public Class QUARITIX_Main
     ''' before InitializeComponent so the form loads its localized resources.
     ''' </summary>
     Public Sub New()
-        Dim CurrentCulture As String
-        CurrentCulture = My.Application.UICulture.Name
         Select Case Command()
             Case "de-DE"
                 My.Application.ChangeUICulture("de-DE")
@@ -249,9 +247,7 @@ Partial Public Class QUARITIX_Main
                 ' AUTO scans every offered port at every AUTOBAUDS rate. Any other choice narrows
                 ' the scan to one port at one baud.
                 If DefPort = "AUTO" Or IsNothing(DefPort) Then
-                    ReDim AvailablePorts(SelectablePorts.Length)
                     AvailablePorts = SelectablePorts
-                    ReDim AutoBaudrates(AUTOBAUDS.Length)
                     AutoBaudrates = AUTOBAUDS
                 Else
                     ReDim AvailablePorts(0)

@@ -61,8 +61,7 @@ Partial Public Class QUARITIX_Main
           RichTextBox1.Enabled = False
           InProgress = True
 
-          ' The parentheses pass Me.Handle by value.
-          ShowCloseButton((Me.Handle), False)
+          ShowCloseButton(Me.Handle, False)
           Me.Cursor = Cursors.WaitCursor
 
           ' e ends at 0 when no port answered OK, or when the answering port could not be
@@ -281,7 +280,7 @@ Partial Public Class QUARITIX_Main
                         ProgressBar1.Value = 0
                         InProgress = False
                         RichTextBox1.Enabled = True
-                        ShowCloseButton((Me.Handle), True)
+                        ShowCloseButton(Me.Handle, True)
                         Me.Cursor = Cursors.Default
 
                         Exit Sub
@@ -308,7 +307,7 @@ Partial Public Class QUARITIX_Main
                       ProgressBar1.Value = 0
                       InProgress = False
                       RichTextBox1.Enabled = True
-                      ShowCloseButton((Me.Handle), True)
+                      ShowCloseButton(Me.Handle, True)
                       Me.Cursor = Cursors.Default
 
                       Try
@@ -354,7 +353,7 @@ Partial Public Class QUARITIX_Main
                     InProgress = False
                     ProgressBar1.Value = 0
                     RichTextBox1.Enabled = True
-                    ShowCloseButton((Me.Handle), True)
+                    ShowCloseButton(Me.Handle, True)
                     Me.Cursor = Cursors.Default
 
                     Exit Sub
@@ -393,7 +392,7 @@ Partial Public Class QUARITIX_Main
         InProgress = False
         ProgressBar1.Value = 0
         RichTextBox1.Enabled = True
-        ShowCloseButton((Me.Handle), True)
+        ShowCloseButton(Me.Handle, True)
         Me.Cursor = Cursors.Default
 
       Case 1
@@ -420,7 +419,7 @@ Partial Public Class QUARITIX_Main
           RichTextBox1.Enabled = True
           InProgress = True
 
-          ShowCloseButton((Me.Handle), False)
+          ShowCloseButton(Me.Handle, False)
           Me.Cursor = Cursors.WaitCursor
 
           e = 0
@@ -550,7 +549,6 @@ Partial Public Class QUARITIX_Main
                   SerialPort1.DiscardInBuffer()
                   SerialPort1.DiscardOutBuffer()
 
-                  v = ""
                   v = TalkQUARITIX(PrefixChars & "*" & StaAddr & "LEVEL" & CR, "VOLTAGE", 20, 2000, 5)
 
                   If v.Contains("VOLTAGE") Then
@@ -566,7 +564,6 @@ Partial Public Class QUARITIX_Main
                   ' The boot build number is only read from stations with firmware 3.0221 or
                   ' later.
                   If PortFound(e).MicroVersion >= 3.0221 Then
-                    v = ""
                     ' Reads 8 bytes at 0x3F30. The reply line starts with "00003F30:" (characters
                     ' 0-8), followed by space-separated hex bytes: byte n sits at 10 + 3n and 11 +
                     ' 3n. At least 33 characters hold all eight bytes.
@@ -785,7 +782,7 @@ Partial Public Class QUARITIX_Main
           CancelProgress = False
           ProgressBar1.Value = 0
           RichTextBox1.Enabled = True
-          ShowCloseButton((Me.Handle), True)
+          ShowCloseButton(Me.Handle, True)
           Me.Cursor = Cursors.Default
 
         End If
@@ -883,10 +880,8 @@ Partial Public Class QUARITIX_Main
                 ' "3F3000" is a data record at 0x3F30. Data starts at character 9. The two 32-bit
                 ' words are little-endian: data "01000000" reads as 1.
                 If e = 0 And Mid(v, 4, 6) = "3F3000" Then
-                  ' The result of ToString("D4") is converted back to a number on assignment under
-                  ' Option Strict Off, so only the numeric value is kept.
-                  e = Convert.ToInt32(v(15) & v(16) & v(13) & v(14) & v(11) & v(12) & v(9) & v(10), 16).ToString("D4")
-                  FileBootBuildnum = Convert.ToInt32(v(23) & v(24) & v(21) & v(22) & v(19) & v(20) & v(17) & v(18), 16).ToString("D4")
+                  e = Convert.ToInt32(v(15) & v(16) & v(13) & v(14) & v(11) & v(12) & v(9) & v(10), 16)
+                  FileBootBuildnum = Convert.ToInt32(v(23) & v(24) & v(21) & v(22) & v(19) & v(20) & v(17) & v(18), 16)
 
                   'Falls keine oder falsche Ident oder die Boot-Buildnummer ungültig ist
                   If e <> 0 Or FileBootBuildnum > 9999 Then FileBootBuildnum = 0
@@ -909,7 +904,7 @@ Partial Public Class QUARITIX_Main
                 End If
 
                 If e = 2 And Mid(v, 4, 6) = "7F1000" Then
-                  FileFlashBuildnum = Convert.ToInt32(v(15) & v(16) & v(13) & v(14) & v(11) & v(12) & v(9) & v(10), 16).ToString("D4")
+                  FileFlashBuildnum = Convert.ToInt32(v(15) & v(16) & v(13) & v(14) & v(11) & v(12) & v(9) & v(10), 16)
                   ' Combines the major version with the build number. Example: major 3 and build
                   ' 221 give "3.0221", so VerFile = 3.0221, comparable with the MicroVersion the
                   ' station reports.
@@ -1000,10 +995,8 @@ Partial Public Class QUARITIX_Main
               ' Defs would overwrite the station settings, so a backup on the station is offered
               ' first.
               If (ProgrammingFlags And PGM_FLG_DEFS) Then
-                ' OkCancel Or AbortRetryIgnore is 1 Or 2 = 3 (YesNoCancel), and Critical Or
-                ' Question is 16 Or 32 = 48 (Exclamation). Yes saves a backup, Cancel aborts, and
-                ' No continues without a backup.
-                i = MsgBox(My.Resources.QUARITIX_WUpStrings.sOverwriteSettings1 & vbCrLf & My.Resources.QUARITIX_WUpStrings.sOverwriteSettings2, CType(MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, MsgBoxStyle), My.Resources.QUARITIX_WUpStrings.sAttention)
+                ' Yes saves a backup, Cancel aborts, and No continues without a backup.
+                i = MsgBox(My.Resources.QUARITIX_WUpStrings.sOverwriteSettings1 & vbCrLf & My.Resources.QUARITIX_WUpStrings.sOverwriteSettings2, MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Exclamation, My.Resources.QUARITIX_WUpStrings.sAttention)
 
                 If i = vbYes Then
                   Me.Cursor = Cursors.WaitCursor
@@ -1040,7 +1033,7 @@ Partial Public Class QUARITIX_Main
                 ' defs version equals MAX_QUARITIX_DEF_Ver, so a newer file needs a second
                 ' confirmation.
                 If schritt > 0 And VerMinDefs > MAX_QUARITIX_DEF_Ver Then
-                  i = MsgBox(My.Resources.QUARITIX_WUpStrings.sOverwriteSettings3, CType(MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical, MsgBoxStyle), My.Resources.QUARITIX_WUpStrings.sAttention)
+                  i = MsgBox(My.Resources.QUARITIX_WUpStrings.sOverwriteSettings3, MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical, My.Resources.QUARITIX_WUpStrings.sAttention)
                   If i = vbCancel Then schritt = 0
 
                 End If
@@ -1058,7 +1051,7 @@ Partial Public Class QUARITIX_Main
                   LenFile -= LenDefs
                 End If
               Else
-                i = MsgBox(My.Resources.QUARITIX_WUpStrings.sUpdateProgNotNecassary, CType(MsgBoxStyle.YesNo Or MsgBoxStyle.Information, MsgBoxStyle), My.Resources.QUARITIX_WUpStrings.sInfoQUARITIX_MCVer)
+                i = MsgBox(My.Resources.QUARITIX_WUpStrings.sUpdateProgNotNecassary, MsgBoxStyle.YesNo Or MsgBoxStyle.Information, My.Resources.QUARITIX_WUpStrings.sInfoQUARITIX_MCVer)
 
                 ' Declining the program update leaves a defs-only or boot-only pass. When neither
                 ' is needed the step is abandoned.
@@ -1187,7 +1180,7 @@ Partial Public Class QUARITIX_Main
           ProgressBar1.Value = 0
           RichTextBox1.Enabled = True
 
-          ShowCloseButton((Me.Handle), True)
+          ShowCloseButton(Me.Handle, True)
           Me.Cursor = Cursors.Default
 
           Exit Sub
@@ -1219,7 +1212,7 @@ Partial Public Class QUARITIX_Main
           v = v.Substring(v.IndexOf("VERSION "))
 
           If v.Length < 11 Then
-            v &= TalkQUARITIX(PrefixChars & "", CR, 1, 5000, 1)
+            v &= TalkQUARITIX(PrefixChars, CR, 1, 5000, 1)
           End If
 
           elapsedTime = 0
@@ -1231,7 +1224,7 @@ Partial Public Class QUARITIX_Main
           ProgressBar1.Tag = -1
 
           If v.Length >= 11 Then
-            VerQUARITIX = Val(Mid(v.Substring(v.IndexOf("VERSION ") + 8), 1))
+            VerQUARITIX = Val(v.Substring(v.IndexOf("VERSION ") + 8))
 
             ' Compares versions in bands of ten after CInt rounding, which rounds halves to even.
             ' Example: 3.0221 and 4.9 both give 0, while 6.1 gives 1, so only 3.x against 6.x
@@ -1376,7 +1369,7 @@ Partial Public Class QUARITIX_Main
 
           InProgress = False
           RichTextBox1.Enabled = True
-          ShowCloseButton((Me.Handle), True)
+          ShowCloseButton(Me.Handle, True)
           Me.Cursor = Cursors.Default
 
           Exit Sub
@@ -1447,7 +1440,7 @@ Partial Public Class QUARITIX_Main
           RichTextBox1.Enabled = False
           InProgress = True
 
-          ShowCloseButton((Me.Handle), False)
+          ShowCloseButton(Me.Handle, False)
           Me.Cursor = Cursors.WaitCursor
 
           elapsedTime = 0
@@ -1470,7 +1463,7 @@ Partial Public Class QUARITIX_Main
 
             If d > 9.99E-05 Then
               If d > 1 Then d = 1
-              v = (d).ToString("P2")
+              v = d.ToString("P2")
               RichTextBox1.SelectionStart = s
               RichTextBox1.SelectionLength = v.Length
               RichTextBox1.SelectedText = v
@@ -1790,11 +1783,10 @@ Partial Public Class QUARITIX_Main
                 k = 0 'number of unexpected DLE-XONs received
                 SerialPort1.DiscardInBuffer()
                 SerialPort1.DiscardOutBuffer()
-                v = ""
                 ' i is reset for every file line, so each pass sends exactly one line and asks for
                 ' i × 2 = 2 characters, one DLE answer. All sDLE_* strings are matched on their
                 ' first two characters, DLE plus a code.
-                v = TalkQUARITIX(PrefixChars & u, sDLE, (i * 2), 10000, 1)
+                v = TalkQUARITIX(PrefixChars & u, sDLE, i * 2, 10000, 1)
 
                 If v.Contains(sDLE) Then
                   j = v.IndexOf(sDLE)
@@ -1807,7 +1799,7 @@ Partial Public Class QUARITIX_Main
                     ' On DLE XOFF the answer is read further until an ACK arrives, and that ACK is
                     ' counted on a later pass of this loop.
                     If String.Compare(v, 0, sDLE_XOFF, 0, 2) = 0 Then       'Repeat Request
-                      v &= TalkQUARITIX(PrefixChars & "", sDLE_ACK, 1, 5000, 1)
+                      v &= TalkQUARITIX(PrefixChars, sDLE_ACK, 1, 5000, 1)
 
                     ElseIf String.Compare(v, 0, sDLE_XON, 0, 2) = 0 Then       'Done
                       'ignorieren
@@ -1830,7 +1822,7 @@ Partial Public Class QUARITIX_Main
                       k += 1
 
                       If k < 6 Then
-                        v &= TalkQUARITIX(PrefixChars & "", "", 1, 1000, 1)
+                        v &= TalkQUARITIX(PrefixChars, "", 1, 1000, 1)
 
                       End If
 
@@ -1861,7 +1853,7 @@ Partial Public Class QUARITIX_Main
                   ' No DLE at all costs one attempt. "NO CARRIER" in the extra read ends the modem
                   ' transfer at once with c = 0.
                   c -= 1
-                  v &= TalkQUARITIX(PrefixChars & "", sDLE, 1, 1000, 1)
+                  v &= TalkQUARITIX(PrefixChars, sDLE, 1, 1000, 1)
                   If v.Contains("NO CARRIER") Then c = 0
 
                 End If
@@ -1958,7 +1950,7 @@ Partial Public Class QUARITIX_Main
               ProgressBar1.Value = 0
               RichTextBox1.Enabled = True
 
-              ShowCloseButton((Me.Handle), True)
+              ShowCloseButton(Me.Handle, True)
               Me.Cursor = Cursors.Default
 
               FS.Close()
@@ -2163,7 +2155,7 @@ Partial Public Class QUARITIX_Main
                   ProgressBar1.Value = 0
                   RichTextBox1.Enabled = True
 
-                  ShowCloseButton((Me.Handle), True)
+                  ShowCloseButton(Me.Handle, True)
                   Me.Cursor = Cursors.Default
 
                   Exit Sub
@@ -2287,7 +2279,7 @@ Partial Public Class QUARITIX_Main
                 ProgressBar1.Value = 0
                 RichTextBox1.Enabled = True
 
-                ShowCloseButton((Me.Handle), True)
+                ShowCloseButton(Me.Handle, True)
                 Me.Cursor = Cursors.Default
 
                 Exit Sub
@@ -2306,7 +2298,7 @@ Partial Public Class QUARITIX_Main
         ' Only after a backup was acknowledged in step 2.
         If PortFound(PFindex).backup Then
           j = 0
-          i = MsgBox(My.Resources.QUARITIX_WUpStrings.sBackupMade1 & vbCrLf & My.Resources.QUARITIX_WUpStrings.sBackupMade2, CType(MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, MsgBoxStyle), My.Resources.QUARITIX_WUpStrings.sAttention)
+          i = MsgBox(My.Resources.QUARITIX_WUpStrings.sBackupMade1 & vbCrLf & My.Resources.QUARITIX_WUpStrings.sBackupMade2, MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation, My.Resources.QUARITIX_WUpStrings.sAttention)
 
           If i = vbYes Then
             Me.Cursor = Cursors.WaitCursor
@@ -2343,7 +2335,7 @@ Partial Public Class QUARITIX_Main
               Loop Until v.Contains("|") Or v.Contains(sDLE) Or j > 30
 
             Else
-              ' 99 is above 30, so a missing first answer, or declining at 1998, also shows
+              ' 99 is above 30, so a missing first answer, or declining the load, also shows
               ' sBackupMadeErr below.
               j = 99
 
@@ -2397,7 +2389,7 @@ Partial Public Class QUARITIX_Main
 
         InProgress = False
         RichTextBox1.Enabled = True
-        ShowCloseButton((Me.Handle), True)
+        ShowCloseButton(Me.Handle, True)
         Me.Cursor = Cursors.Default
         ProgressBar1.Tag = 0
         ProgressBar1.Value = 0
@@ -2437,7 +2429,7 @@ Partial Public Class QUARITIX_Main
           ProgressBar1.Value = 0
           RichTextBox1.Enabled = True
 
-          ShowCloseButton((Me.Handle), True)
+          ShowCloseButton(Me.Handle, True)
           Me.Cursor = Cursors.Default
 
           Exit Sub
@@ -2469,7 +2461,7 @@ Partial Public Class QUARITIX_Main
           v = TalkQUARITIX(PrefixChars & "!" & StaAddr & "?0" & CR, "*+ QUARITIX/EZ V", 14, 1000, 10)
 
           If v.Contains("*+ QUARITIX/EZ V") Then
-            sVerQUARITIX = Val(Mid(v.Substring(v.IndexOf("*+ QUARITIX/EZ V") + 16), 1)).ToString("F4", System.Globalization.CultureInfo.InvariantCulture)
+            sVerQUARITIX = Val(v.Substring(v.IndexOf("*+ QUARITIX/EZ V") + 16)).ToString("F4", System.Globalization.CultureInfo.InvariantCulture)
             RichTextBox1.Rtf = Mid(RichTextBox1.Rtf, 1, RichTextBox1.Rtf.LastIndexOf(" ") + 1) & "\cf3 OK \cf1\par{\pict\wmetafile8\picw847\pich847\picwgoal480\pichgoal480 0100090000036a01000000004101000000000400000003010800050000000b0200000000050000000c0220002000030000001e000400000007010400040000000701040041010000410b2000cc00200020000000000020002000000000002800000020000000200000000100040000000000000000000000000000000000000000000000000000000000ffffff00ff00000080000000c0c0c00000000000000000000000000000000000000000000000000000000000000000000000000000000000000000001111111111111111000111111111111111111111111111103330111111111111111111111111110322230111111111111111111111111102222301111111111111111111111111022223011111111111111111111111110222230111111111111111111111111102422301111111111111111111111111021223011111111111111111111111110212230111111111111111111111111102122301111111111111111111111111021223011111111111111111111111110212230111111111111111111111111102122301111111111111111111111111021223011111111111111111111111110212230111111111111111111111111102122301111111111111111111111111021223011111111111111111111111110212230111111111111111111111111102122301111111111111111111111111021223011111111111111111111111110242230111111111111111111111111102242301111111111111111111111111102230111111111111111111111111111100011111111111111111111111111111111111111111111111111111111111110001111111111111111111111111111033301111111111111111111111111103222301111111111111111111111111024223011111111111111111111111110214230111111111111111111111111110223011111111111111111111111111110001111111111111040000002701ffff030000000000}\cf0 " & My.Resources.QUARITIX_WUpStrings.sInfoFirmVersQUARITIX & " \cf1 " & sVerQUARITIX & " \par\par}"
             RichTextBox1.SelectionStart = RichTextBox1.TextLength
             RichTextBox1.ScrollToCaret()
@@ -2526,13 +2518,13 @@ Partial Public Class QUARITIX_Main
         ProgressBar1.Value = 0
         RichTextBox1.Enabled = True
 
-        ShowCloseButton((Me.Handle), True)
+        ShowCloseButton(Me.Handle, True)
         Me.Cursor = Cursors.Default
 
       ' Tears everything down and closes the form. Nothing after Me.Close() may use these controls
       ' or the port.
       Case 9
-        ShowCloseButton((Me.Handle), True)
+        ShowCloseButton(Me.Handle, True)
         PFindex = -1
         InProgress = False
         Timer1.Enabled = False
