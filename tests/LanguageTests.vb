@@ -2,7 +2,7 @@ Imports System.Diagnostics
 Imports System.IO
 
 ''' <summary>
-''' Job 2: the culture on the command line. Command() is the process's own, so each language runs
+''' The culture on the command line. Command() is the process's own, so each language runs
 ''' in a process of its own: this test assembly started with the culture name, which shows the
 ''' main form as the program does and prints its title and log.
 ''' </summary>

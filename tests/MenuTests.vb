@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Reflection
 
-''' <summary>Jobs 4, 5, 11, 12 and 13: the context menu, the settings and closing the window.</summary>
+''' <summary>The context menu, the settings and closing the window.</summary>
 Public Class MenuTests
     ''' <summary>Types a character into a control as the keyboard does; True when the control took it.</summary>
     Private Shared Function Typed(ByVal box As Control, ByVal c As Char) As Boolean

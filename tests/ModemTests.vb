@@ -1,4 +1,4 @@
-''' <summary>Job 6: step 0 reaches a station through a modem; the update over it hangs up at its end.</summary>
+''' <summary>Step 0 reaches a station through a modem; the update over it hangs up at its end.</summary>
 Public Class ModemTests
 
     ''' <summary>A reply for ModemDialog: the number and the lines of the pre modem commands, then OK.</summary>

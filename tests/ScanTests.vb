@@ -1,4 +1,4 @@
-''' <summary>Job 3: a click at step 1 scans the serial ports for a station.</summary>
+''' <summary>A click at step 1 scans the serial ports for a station.</summary>
 Public Class ScanTests
 
     <Fact>

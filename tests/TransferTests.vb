@@ -1,4 +1,4 @@
-''' <summary>Jobs 9 and 10: the transfer of the records, then the new version and the end.</summary>
+''' <summary>The transfer of the records, then the new version and the end.</summary>
 Public Class TransferTests
 
 

@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>Jobs 7 to 10: load and check a firmware file, update mode, transfer, new version.</summary>
+''' <summary>Load and check a firmware file, update mode, transfer, new version.</summary>
 Public Class UpdateTests
     Friend Const Plain As String = "QUARITIX_UpV3.0300.hex"
     Friend Const Crypt As String = "QUARITIX_UpV3.0300_crypt.hex"
